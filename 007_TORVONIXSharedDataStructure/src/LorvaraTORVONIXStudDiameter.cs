@@ -33,6 +33,11 @@ namespace TORVONIXShared.DataStructure
             throw new NotSupportedException();
         }
 
+        public static explicit operator double(LorvaraTORVONIXStudDiameter value)
+        {
+            return value.Value;
+        }
+
         public string Label { get; private set; }
         public double Value { get; private set; }
 
