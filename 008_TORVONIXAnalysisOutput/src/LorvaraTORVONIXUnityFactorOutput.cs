@@ -8,12 +8,19 @@ namespace TORVONIXAnalysisOutput
         UnDefined = 0,
         DeckBending = 1, DeckVerticalShear = 2, DeckWebCrushing = 3, MomentShearInteraction = 4, MomentWebCrush = 5,
         SlabBending = 6, SlabVerticalShear = 7, SlabShearBond = 8, SlabShearPunch= 9,
-        DeckDefDuringConst = 10, DeckDefTotal = 11, NaturalFrequency = 12, ImposedDef = 13, InteractionAtInternalSpan = 14, Fire = 15
+        DeckDefDuringConst = 10, DeckDefTotal = 11, NaturalFrequency = 12, ImposedDef = 13, InteractionAtInternalSpan = 14, Fire = 15,
+        Normal = 16, LessThan = 17, EofE = 18
     }
 
     public class LorvaraTORVONIXUnityFactorOutput
     {
         private LorvaraTORVONIXUnityFactorOutput()
+        {
+
+        }
+
+        public LorvaraTORVONIXUnityFactorOutput(String name, Double value)
+            : this(name, value, LorvaraTORVONIXUnityFactorType.UnDefined, true)
         {
 
         }

@@ -503,7 +503,23 @@ L0:     'error handler
     <System.Runtime.InteropServices.ComVisible(True)> _
     Public Function analyse() As Boolean
         Dim value As Boolean
-        ' The copy must come first, because the fire comparison below reads Fire.prd and
+        ' These run before SetGlobalsFromProps, so the replacement bar diameter and mesh type reach
+        ' Bar.dia and Mesh.type in this run.
+        calculateBarDia()
+        calculateMesh()
+
+        ' Single zeroes span2, Multiple makes span2 equal to span1, and DoubleOrContinuous leaves
+        ' it as set. These writes go to the stored property before the copy is taken.
+        Select Case spanType
+            Case modGLB.SpanType_Index.Single
+                span2 = 0
+            Case modGLB.SpanType_Index.DoubleOrContinuous
+                GoTo L0
+            Case modGLB.SpanType_Index.Multiple
+                span2 = span1
+        End Select
+L0:
+        ' The copy must come before the fire comparison below, which reads Fire.prd and
         ' Fire.prdMax from it. Clearing afterwards also discards any error raised while copying.
         SetGlobalsFromProps()
         ClearErrorProps()
@@ -545,22 +561,6 @@ L0:     'error handler
         ' index_all at 3, giving NUMALL 2.
         modGLB.NUMALR = index_alr - 1
         modGLB.NUMALL = index_all - 1
-        ' These run after SetGlobalsFromProps, so the replacement bar diameter and mesh type reach
-        ' Bar.dia and Mesh.type only at the next copy.
-        calculateBarDia()
-        calculateMesh()
-
-        ' Single zeroes span2, Multiple makes span2 equal to span1, and DoubleOrContinuous leaves
-        ' it as set. These writes go to the stored property after the copy has already been taken.
-        Select Case spanType
-            Case modGLB.SpanType_Index.Single
-                span2 = 0
-            Case modGLB.SpanType_Index.DoubleOrContinuous
-                GoTo L0
-            Case modGLB.SpanType_Index.Multiple
-                span2 = span1
-        End Select
-L0:
         lValue = "ALL"
         ' modANAL.Analyse sets value to True on failure, hence the negation.
         modANAL.Analyse(value, lValue)
@@ -797,7 +797,7 @@ L0:
                     beam_EI_mm = 1 / 76.8 * beam_L_mm * (beam_L_mm * 1000) ^ 3
                     For k3 = 1 To i
                         'deflection_ro (in mm)
-                        a = xi(k3)
+                        a = xi(k3 - 1)
                         deflection_ro = -1 / 24 * (2.0 * beam_L_mm * a ^ 3 - a ^ 4 - beam_L_mm ^ 3 * a) * 1000000000
                         deflection_ro_mm(k3) = deflection_ro / beam_EI_mm * NS.defpr
                     Next k3
@@ -810,9 +810,8 @@ L0:
 
                         'get deflection due to deck force
                         BeSelf.SimpleInterpolation(xi(k3 - 1), NS.xi, NS.defii, interpolation)
-                        interpolation = interpolation + interpolation
-                        BeSelf.SimpleInterpolation(xi(k3 - 1), NS.xi, NS.defAi, interpolation)
-                        interpolation = interpolation + interpolation
+                        BeSelf.SimpleInterpolation(xi(k3 - 1), NS.xi, NS.defAi, m1y)
+                        interpolation = interpolation + m1y
                         interpolation = interpolation + deflection_ro_mm(k3)
                         DefTa(k3) = interpolation
                         interpolation = 0

@@ -456,7 +456,7 @@ Partial Public Class PRISAVIA
 
 
     '---- quick access to PRISAVIA option settings
-    <ComVisible(True)> Public Property FBond_Lim() As Single
+    <ComVisible(True)> Public Property Fbond_Lim() As Single
         Get
             FBond_Lim = lFbond_Lim
         End Get
@@ -770,7 +770,7 @@ Partial Public Class PRISAVIA
     End Property
 
     'read only values
-    <ComVisible(True)> Public ReadOnly Property Punch_nu_Rdmax() As Single
+    <ComVisible(True)> Public ReadOnly Property punch_nu_Rdmax() As Single
         Get
             ' Intermediate Eurocode results are read from rslt_intermediate and reflect the last
             ' EC analysis run.
@@ -778,19 +778,19 @@ Partial Public Class PRISAVIA
         End Get
     End Property
 
-    <ComVisible(True)> Public ReadOnly Property Punch_nu_Rdc() As Single
+    <ComVisible(True)> Public ReadOnly Property punch_nu_Rdc() As Single
         Get
             Punch_nu_Rdc = rslt_intermediate.EC_NS_slab_Punch_shear.nu_Rdc
         End Get
     End Property
 
-    <ComVisible(True)> Public ReadOnly Property Punch_ShearA_conc() As Single
+    <ComVisible(True)> Public ReadOnly Property punch_ShearA_conc() As Single
         Get
             Punch_ShearA_conc = rslt_intermediate.EC_NS_slab_Punch_shear.ShearA_conc
         End Get
     End Property
 
-    <ComVisible(True)> Public ReadOnly Property Punch_ShearA_control() As Single
+    <ComVisible(True)> Public ReadOnly Property punch_ShearA_control() As Single
         Get
             Punch_ShearA_control = rslt_intermediate.EC_NS_slab_Punch_shear.ShearA_control
         End Get
@@ -1345,7 +1345,7 @@ Partial Public Class PRISAVIA
 
     <ComVisible(True)> Public Property deck_xcrit() As Single
         Get
-            deck_xcrit = ldeck_xcrit
+            deck_xcrit = Deck.xcrit
         End Get
         Set(ByVal Value As Single)
             ldeck_xcrit = Value
@@ -1537,7 +1537,7 @@ Partial Public Class PRISAVIA
         End Set
     End Property
 
-    <ComVisible(True)> Public Property fire_euroMeth() As Integer
+    <ComVisible(True)> Public Property fire_EuroMeth() As Integer
         Get
             fire_euroMeth = Fire.FireEuroMeth
         End Get
@@ -2937,7 +2937,7 @@ Partial Public Class PRISAVIA
         End Set
     End Property
 
-    <ComVisible(True)> Public ReadOnly Property lLoad_dlcSuperPonding() As Single
+    <ComVisible(True)> Public ReadOnly Property lload_dlcSuperPonding() As Single
         Get
             lLoad_dlcSuperPonding = modGLB.lLoad.dlc_SuperPonding
         End Get
@@ -3358,19 +3358,19 @@ Partial Public Class PRISAVIA
         End Set
     End Property
 
-    <ComVisible(True)> Public Property Ixh() As Single
+    <ComVisible(True)> Public Property deck_Ixh() As Single
         Get
             ' Stored in ldeck_Ixh and copied into Deck.Ixh.
-            Ixh = ldeck_Ixh
+            deck_Ixh = ldeck_Ixh
         End Get
         Set(ByVal Value As Single)
             ldeck_Ixh = Value
         End Set
     End Property
 
-    <ComVisible(True)> Public Property WCC() As Single
+    <ComVisible(True)> Public Property deck_WCC() As Single
         Get
-            WCC = ldeck_WCC
+            deck_WCC = ldeck_WCC
         End Get
         Set(ByVal Value As Single)
             ldeck_WCC = Value
@@ -3380,7 +3380,7 @@ Partial Public Class PRISAVIA
     ''' <summary>
     ''' Selects the design code (design_code enumeration value).
     ''' </summary>
-    <ComVisible(True)> Public Property curProject_iCode() As Integer
+    <ComVisible(True)> Public Property curProject_icode() As Integer
         Get
             curProject_iCode = lcurProject_icode
         End Get

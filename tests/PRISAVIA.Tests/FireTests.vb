@@ -1,0 +1,157 @@
+Imports PRISAVIA.PRISAVIA_DLL
+
+''' <summary>
+''' Fire resistance through the engine's public API (analyse). The expected resistances are worked
+''' by hand from the formulas of modFIRE for a 130 mm slab on a 60 mm trapezoidal deck (pitch 300,
+''' trough 120, crest 100), two 3 m spans on 100 mm supports, 12 mm bars at 30-35 mm axis distance.
+''' </summary>
+Public Class FireTests
+
+    Private Shared Function NewSlab(ByVal code As Integer, ByVal prd As Single) As PRISAVIA.PRISAVIA_DLL.PRISAVIA
+        Dim e As New PRISAVIA.PRISAVIA_DLL.PRISAVIA()
+        e.reset()
+        e.curProject_icode = code
+        e.iLocale = 1
+        If code = 0 Then
+            e.fire_Meth = 0
+            e.psf_FIRE = 1.0F : e.psf_dead = 1.4F : e.psf_live = 1.6F : e.psf_sdead = 1.4F
+        Else
+            e.fire_EuroMeth = 1
+            e.Europsf_gamma_G = 1.35F : e.Europsf_gamma_Q = 1.5F : e.Europsf_xi = 0.925F
+            e.Europsf_psi0 = 0.7F : e.Europsf_psi1 = 0.5F : e.Europsf_psi2 = 0.3F
+            e.Europsf_gamma_M0 = 1 : e.Europsf_gamma_M1 = 1 : e.Europsf_gamma_C = 1.5F : e.Europsf_gamma_S = 1.15F : e.Europsf_gamma_VS = 1.25F
+        End If
+        e.deck_LongShearMeth = 1
+        e.fire_prd = prd
+        e.fire_Pro = 0.5F
+        e.deck_pyFireMax = 350
+        e.lLoad_cdL = 180 : e.lLoad_cdLA = 20 : e.lLoad_cdLnP = 180 : e.lLoad_cdLAnP = 20
+        e.lLoad_idL = 350 : e.lLoad_idLA = 20 : e.lLoad_tdL = 250 : e.lLoad_tdLA = 30 : e.lLoad_NFL = 5
+
+        e.span1 = 3 : e.span2 = 3 : e.supwidth = 100 : e.propWidth = 100 : e.deck_Prop = 1 : e.spanType = 2
+        e.lLoad_ilo = 3.5F : e.lLoad_scs = 0.5F : e.lLoad_sfi = 0.5F : e.lLoad_ilp = 1
+
+        e.slab_rhoD = 2350 : e.slab_rhoW = 2400 : e.slab_type = 0 : e.slab_h = 130 : e.slab_alpha = 10
+        e.slab_class = "C25/30" : e.slab_fck = 25 : e.slab_fcu = 30 : e.slab_continuity = 1
+
+        e.deck_h = 60 : e.deck_wtr = 120 : e.deck_wcr = 100 : e.deck_st = 300 : e.deck_tn = 0.9F : e.deck_t = 0.86F
+        e.deck_ap = 1500 : e.deck_wt = 0.1F : e.deck_yp = 30 : e.deck_Ix = 1000000.0F : e.deck_Ixh = 900000.0F
+        e.deck_MrP = 6 : e.deck_MrN = 5 : e.deck_Mr = 150 : e.deck_Kr = 0.05F : e.deck_tauuRD = 0.15F
+        e.pdlim = 0 : e.deck_Pw = 40 : e.deck_WCC = 1 : e.deck_EIhog_k = 1 : e.deck_EIhog_m = 0
+        e.typeofdeck = 1 : e.deck_py = 350 : e.deck_pyR = 350 : e.deck_intRadius = 5
+        e.deck_MfRd = 2 : e.deck_MplRd = 6 : e.deck_PNA = 30 : e.deck_ape = 1500
+        e.deck_FibreDataRefYield = 350 : e.fire_prdmax = 120
+
+        e.stud_dia = 19 : e.stud_no = 0 : e.stud_use = False
+        e.bar_dia = 12 : e.bar_py = 500 : e.bar_yr = 35
+        e.slab_reinfType = 1 : e.mesh_cover = 20 : e.mesh_py = 500 : e.mesh_layer = 1 : e.mesh_type = "A193"
+        Return e
+    End Function
+
+    Private Shared Sub Near(ByVal expected As Double, ByVal actual As Double)
+        Assert.True(Math.Abs(expected - actual) <= 0.005 * Math.Abs(expected) + 0.001, "expected " & expected & ", got " & actual)
+    End Sub
+
+    ' Ma = (SLW + FIL1 + FIL2)·Leff²/8 with Leff = max(3 - 0.1, 3 - 0.15) = 2.9 m, and UF = Ma/Mr.
+    Private Shared Sub CheckFireMoment(ByVal e As PRISAVIA.PRISAVIA_DLL.PRISAVIA, ByVal psiFire As Single)
+        Near(2.9, e.fire_Leff)
+        Near(psiFire * 0.5 * 3.5, e.fire_FIL1)
+        Near(0.5 * 3.5 + 1, e.fire_FIL2)
+        Near((e.fire_SLW + e.fire_FIL1 + e.fire_FIL2) * 2.9 ^ 2 / 8, e.fire_Ma)
+        Near(e.fire_Ma / e.fire_Mr, e.ufs_mm)
+        Assert.Equal(-1.0F, e.fire_upLift)
+    End Sub
+
+    ''' <summary>
+    ''' BS 5950 simple method (Fire210): bar force in the rib at the fitted rib temperature, mesh
+    ''' hogging from the concrete block in the rib; an end span carries M0 with
+    ''' M0 - Mh/2 + Mh²/(16·M0) = Ms.
+    ''' </summary>
+    <Theory>
+    <InlineData(60.0F, 11.058, 3.4599, 12.7292)>
+    <InlineData(120.0F, 1.72896, 0.93557, 2.17155)>
+    Public Sub BS_mesh_slab_simple_method(ByVal prd As Single, ByVal msag As Double, ByVal mhog As Double, ByVal mr As Double)
+        Dim e = NewSlab(0, prd)
+        Assert.True(e.analyse(), e.Error_Message)
+        Near(msag, e.fire_Msag)
+        Near(mhog, e.fire_Mhog)
+        Near(mr, e.fire_Mr)
+        CheckFireMoment(e, 1.0F)
+    End Sub
+
+    ''' <summary>
+    ''' Eurocode mesh + deck method (UK NCCI) on an end span: mesh and residual deck strength in
+    ''' sagging, mesh over the support in hogging, temperatures from the EN 1994-1-2 Annex D fits.
+    ''' The fire imposed load takes psi1.
+    ''' </summary>
+    <Theory>
+    <InlineData(60.0F, 5.97214, 3.83129, 7.7697)>
+    <InlineData(120.0F, 3.98527, 1.29921, 4.612)>
+    Public Sub EC_mesh_deck_slab(ByVal prd As Single, ByVal msag As Double, ByVal mhog As Double, ByVal mr As Double)
+        Dim e = NewSlab(1, prd)
+        e.mesh_cover = 30
+        Assert.True(e.analyse(), e.Error_Message)
+        Near(msag, e.fire_Msag)
+        Near(mhog, e.fire_Mhog)
+        Near(mr, e.fire_Mr)
+        CheckFireMoment(e, 0.5F)
+    End Sub
+
+    ''' <summary>
+    ''' BS fibre slab within the profile's maximum period: ABF on the moment-curvature table. On a
+    ''' single span the midspan moment w·L²/8 is set against the largest sagging resistance of the
+    ''' table (20 kNm; the last row is never read).
+    ''' </summary>
+    <Fact>
+    Public Sub BS_fibre_slab_through_fibre_table()
+        Dim e = NewSlab(0, 60)
+        e.fire_Meth = 1
+        e.spanType = 1
+        e.slab_reinfType = 0
+        e.mesh_type = "A142"
+        AddFibreTable(e)
+        Assert.True(e.analyse(), e.Error_Message)
+        Assert.True(e.Out_fibre)
+        Dim w As Double = e.fire_SLW + e.fire_FIL1 + e.fire_FIL2
+        Near(-w * 3 ^ 2 / 8, e.FibreMaxSpanMom)
+        Near(-20000000.0, e.Min_mom)
+        Near(w * 3 ^ 2 / 8 / 20, e.Fire_UF1)
+        Near(e.Fire_UF1, e.ufs_mm)
+    End Sub
+
+    ''' <summary>
+    ''' Beyond the profile's maximum period the fibre analysis is not used: the slab is checked by
+    ''' the fire engineering method (FireShallow) on the temperature table, here 500 °C throughout,
+    ''' so the bar keeps 0.67 and the concrete 0.60 of their strength.
+    ''' </summary>
+    <Fact>
+    Public Sub BS_fibre_slab_beyond_maximum_period()
+        Dim e = NewSlab(0, 60)
+        e.fire_Meth = 1
+        e.slab_reinfType = 0
+        e.mesh_type = "A142"
+        e.bar_yr = 30
+        e.fire_prdmax = 30
+        AddFibreTable(e)
+        For i As Integer = 1 To 6
+            e.addFireData(50, 50, 50, 50, 50, 50, 50, 50, 50, 50)
+        Next
+        Assert.True(e.analyse(), e.Error_Message)
+        Assert.False(e.Out_fibre)
+        Near(12.5495, e.fire_Msag)
+        Near(5.07636, e.fire_Mhog)
+        Near(14.9801, e.fire_Mr)
+        Near(e.fire_Ma / e.fire_Mr, e.ufs_mm)
+    End Sub
+
+    Private Shared Sub AddFibreTable(ByVal e As PRISAVIA.PRISAVIA_DLL.PRISAVIA)
+        ' Phi (1/mm), moment (kNm), mean strain, deck force, deck moment: linear through the origin.
+        e.addFireFibreData(-0.0002F, -20, 0.001F, 100, 2)
+        e.addFireFibreData(-0.0001F, -10, 0.0005F, 80, 1.5F)
+        e.addFireFibreData(-0.00001F, -1, 0.0001F, 20, 0.2F)
+        e.addFireFibreData(0.00001F, 1, 0.0001F, 20, 0.2F)
+        e.addFireFibreData(0.0001F, 8, 0.0005F, 60, 1)
+        e.addFireFibreData(0.0002F, 10, 0.001F, 80, 1.5F)
+    End Sub
+
+End Class
