@@ -39,7 +39,7 @@ namespace TORVONIXDataModel
         {
             get
             {
-                return Models.Count(m => m.AnalysisStatus == LorvaraTORVONIXAnalysisStatus.SUCCESS);
+                return Models.Count(m => m.AnalysisStatus == LorvaraTORVONIXAnalysisStatus.Passed);
             }
         }
 
@@ -47,7 +47,7 @@ namespace TORVONIXDataModel
         {
             get
             {
-                return Models.Count(m => m.AnalysisStatus == LorvaraTORVONIXAnalysisStatus.FAILED);
+                return Models.Count(m => m.AnalysisStatus == LorvaraTORVONIXAnalysisStatus.Failed);
             }
         }
 

@@ -1,6 +1,3 @@
-using System.Windows.Resources;
-using System.Windows;
-
 namespace TORVONIXDataResources
 {
     /// <summary>

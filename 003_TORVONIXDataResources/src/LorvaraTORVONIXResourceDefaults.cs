@@ -1,10 +1,9 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
-using System.Windows.Resources;
-using System.Windows;
 using System.Reflection;
 using System.Xml.XPath;
+using TORVONIXShared;
 using TORVONIXShared.DataStructure;
 
 namespace TORVONIXDataResources
@@ -63,7 +62,7 @@ namespace TORVONIXDataResources
 
         
         /// <summary>
-        /// Relative pack-style path resolved through the running WPF application.
+        /// "Assembly;component/path" name of the embedded data file.
         /// </summary>
         private string torvonixDefaultsFile = "TORVONIXDataResources;component/Data/TORVONIXDefaults.xml";
 
@@ -136,12 +135,8 @@ namespace TORVONIXDataResources
 
         private System.IO.Stream GetResourceStream(string resourceFile)
         {
-            // Needs a current WPF application able to resolve the resource URI.
-            StreamResourceInfo s = Application.GetResourceStream(new Uri(resourceFile, UriKind.Relative));
-            if (s == null || s.Stream == null)
-                throw new ApplicationException("Missing resource file: " + resourceFile);
-
-            return s.Stream;
+            // Throws ApplicationException when the resource is missing.
+            return LorvaraTORVONIXSharedFun.GetResourceStream(resourceFile);
         }
         private string GetStringValue(System.Xml.Linq.XElement root, string pro, string at)
         {

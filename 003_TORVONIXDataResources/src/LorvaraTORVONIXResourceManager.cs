@@ -6,7 +6,6 @@ using TORVONIXShared.DataStructure;
 using System.IO;
 using System.Xml.Linq;
 using System.Drawing;
-using System.Windows;
 using TORVONIXShared;
 
 #region using
@@ -41,6 +40,7 @@ namespace TORVONIXDataResources
         private string torvonixProfileDataFile = "TORVONIXDataResources;component/Data/TORVONIXProfileData.xml";
         private string torvonixFireDataFile = "TORVONIXDataResources;component/Data/TORVONIXFireData.xml";
         private string torvonixGradekeyFile = "scope.txt";
+        private const string torvonixFibreTypeFile = "TORVONIXDataResources;component/Data/TORVONIXFibreTypes.xml";
 
 
         /// <summary>
@@ -533,6 +533,22 @@ namespace TORVONIXDataResources
             //No profile found.
             throw new NotSupportedException();
         }
+        /// <summary>
+        /// Loads the fibre types, one per FibreType element of the fibre type data file.
+        /// </summary>
+        public static List<LorvaraTORVONIXFibreType> LoadFibreTypeData()
+        {
+            var res = new List<LorvaraTORVONIXFibreType>();
+            foreach (var x in XDocument.Load(LorvaraTORVONIXSharedFun.GetResourceStream(torvonixFibreTypeFile)).Descendants("FibreType"))
+            {
+                res.Add(new LorvaraTORVONIXFibreType(int.Parse(x.Attribute("ID").Value), x.Attribute("FibreTypeName").Value,
+                    double.Parse(x.Attribute("c1").Value), double.Parse(x.Attribute("g1").Value), double.Parse(x.Attribute("m1").Value),
+                    double.Parse(x.Attribute("c4").Value), double.Parse(x.Attribute("g4").Value), double.Parse(x.Attribute("m4").Value),
+                    x.Attribute("AssociatedSynFibreName").Value, x.Attribute("AssociatedSynFibreDosage").Value));
+            }
+            return res;
+        }
+
         #region Privates for resource loading
         /// <summary>
         /// Loads an list of fires data from a resource based on the given filename.

@@ -6,7 +6,6 @@ using System.Linq;
 using System.Windows;
 using System.Windows.Input;
 using TORVONIXAnalysisOutput;
-using ZenleRio.DataHandling;
 using ZenleRio.IO;
 using ZenleRio.UIControllers;
 using TORVONIXDataModel;
@@ -316,9 +315,13 @@ namespace TalveLio
 		public void AddNewModel()
 		{
 			OnPropertyChanged(LorvaraReflectProUtil.GetProName<MainWindowViewModel>(s => s.NewModelName));
-			// The default name numbers the calculation from the count, for example "Calculation 4"
-			// when three already exist.
-			ProjectController.AddNewModel("Calculation " + (ProjectController.Models.Count + 1));
+			// A unique name typed for the new calculation is used; otherwise the first unused
+			// "Calculation n" is taken, for example "Calculation 2" after it was deleted.
+			var name = (NewModelName ?? "").Trim();
+			for (int n = 1; name == "" || ProjectController.Models.Any(m => m.Name.Trim().ToLower() == name.ToLower()); n++)
+				name = "Calculation " + n;
+			ProjectController.AddNewModel(name);
+			NewModelName = "";
 			IsProjectTabSelected = false;
 			// The new model is added at the end of the list, so the last entry becomes active.
 			ProjectController.ActiveModel = ProjectController.Models[ProjectController.Models.Count - 1];
@@ -467,8 +470,7 @@ namespace TalveLio
 
 		public void OpenRecentProject(string fileName)
 		{
-			FileName = fileName;
-			OpenProject(false, true);
+			OpenProject(false, true, false, fileName);
 		}
 
 		public void OpenProjectOnStartUp()
@@ -501,8 +503,9 @@ namespace TalveLio
 			OpenProject(true, true, true);
 		}
 
-		public void OpenProject(bool ignoreMsg, bool ignoreDlg, bool isStartup = false)
+		public void OpenProject(bool ignoreMsg, bool ignoreDlg, bool isStartup = false, string recentFile = null)
 		{
+			var prevFileName = FileName;
 			try
 			{
 
@@ -516,7 +519,6 @@ namespace TalveLio
 				if (answer == MessageBoxResult.Cancel || answer == MessageBoxResult.Yes)
 					return;
 				var result = ignoreDlg ? MessageBoxResult.OK : MessageBoxResult.None;
-				var prevFileName = FileName;
 				if (!ignoreDlg)
 				{
 					var openDlg = new System.Windows.Forms.OpenFileDialog();
@@ -529,11 +531,17 @@ namespace TalveLio
 						result = MessageBoxResult.OK;
 					}
 				}
+				else if (recentFile != null)
+				{
+					// A recent file is named only after the close step, so a save there never
+					// writes over it.
+					FileName = recentFile;
+				}
 
                 // The grade check runs before the load so the user can refuse before the current
                 // project is replaced. Its answer is also passed to OpenProject, which uses it to
                 // swap in the default grade.
-                bool containsUnsupportedProfile = ProjectController.HasUnsupportedProfileGrades(FileName);
+                bool containsUnsupportedProfile = result == MessageBoxResult.OK && ProjectController.HasUnsupportedProfileGrades(FileName);
 				if (containsUnsupportedProfile && MessageBox.Show("The input file contains a steel grade which is not supported in the installed version of the software. " +
 				                "Please contact TORVONIX for more details.\nWould you like to open the file using the default supported grade? ", "Reset", MessageBoxButton.YesNo,MessageBoxImage.Question) == MessageBoxResult.No)
 					{
@@ -565,6 +573,8 @@ namespace TalveLio
 			catch (LorvaraTORVONIXVersionException v)
 			{
 				MessageBox.Show(v.Message, "File format", MessageBoxButton.OK, MessageBoxImage.Asterisk);
+				// The refused file is not loaded, so the name goes back to the project still open.
+				FileName = isStartup ? "" : prevFileName;
 			}
 			finally
 			{

@@ -83,10 +83,10 @@ namespace TalveLio
             // collapsed to 0, "3" when open.
             gs_splitter.CollapseButtonString = OpAreaCol.Width.Value == 0.0 ? "4" : "3";
 
+            // Counts the models already ticked; CheckBox_Checked counts them again on every toggle.
+            totalNum = 0;
             foreach (LorvaraTORVONIXModelData item in lstProjectModels.Items)
             {
-                // Counts the models already ticked; CheckBox_Checked then adjusts this count by
-                // one per toggle, so both must stay in step.
                 totalNum = item.Report == true ? totalNum + 1 : totalNum;
             }
 
@@ -148,20 +148,15 @@ namespace TalveLio
         }
 
         /// <summary>
-        /// Handles both Checked and Unchecked; a tick adds one and an untick removes one, and the
-        /// button stays enabled while any model is ticked.
+        /// Handles both Checked and Unchecked; the ticked models are counted, and the button stays
+        /// enabled while any model is ticked.
         /// </summary>
         private void CheckBox_Checked(object sender, RoutedEventArgs e)
         {
             CheckBox chk = (CheckBox)sender;
-            if ((bool)chk.IsChecked == true)
-            {
-                totalNum = totalNum + 1;
-            }
-            else 
-            {
-                totalNum = totalNum - 1;
-            }
+            // The binding writes the tick to its model only after this event, so that model's own
+            // box is read.
+            totalNum = ViewModel.ProjectController.Models.Count(m => m == chk.DataContext ? chk.IsChecked == true : m.Report);
 
             if (totalNum > 0)
             {

@@ -2,7 +2,6 @@ using TORVONIXDataModel;
 using TORVONIXShared.DataStructure;
 using TORVONIXShared;
 using ZenleRio.UIControllers;
-using TORVONIXShared.Analysis.StressResult;
 
 namespace TalveLio
 {

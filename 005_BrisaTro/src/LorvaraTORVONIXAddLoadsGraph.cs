@@ -1,4 +1,5 @@
 using TORVONIXDataModel;
+using TORVONIXShared;
 using TORVONIXShared.DataStructure;
 using GLib;
 using GLib.GDrawing;
@@ -237,7 +238,7 @@ namespace BrisaTro
             foreach (LorvaraTORVONIXLoad l in loads)
             {
                 // Get load size and location.
-                if (l.Type == LorvaraTORVONIXLoad.AdditionalLoadType.ADDITIONAL_PARALLEL_LOAD) // Parallel load.
+                if (l.Type == LorvaraTORVONIXLoad.AdditionalLoadType.Parallel) // Parallel load.
                 {
                     LorvaraTORVONIXParallelLoad para = (LorvaraTORVONIXParallelLoad)l;
                     
@@ -259,7 +260,7 @@ namespace BrisaTro
                         l.Name, l.SuperDeadComponent, l.LiveComponenet, height, 
                         width, x1, y1, model.DesignCode);
                 }
-                else if (l.Type == LorvaraTORVONIXLoad.AdditionalLoadType.ADDITIONAL_PERPENDICULAR_LOAD) // Perpendicular load.
+                else if (l.Type == LorvaraTORVONIXLoad.AdditionalLoadType.Perpendicular) // Perpendicular load.
                 {
                     LorvaraTORVONIXPerpendicularLoad perp = (LorvaraTORVONIXPerpendicularLoad)l;
                     
@@ -275,7 +276,7 @@ namespace BrisaTro
                         l.Name, l.SuperDeadComponent, l.LiveComponenet, width, 
                         y1, x1, height, model.DesignCode);
                 }
-                else if (l.Type == LorvaraTORVONIXLoad.AdditionalLoadType.ADDITIONAL_POINT_LOAD) // Point load.
+                else if (l.Type == LorvaraTORVONIXLoad.AdditionalLoadType.Point) // Point load.
                 {
                     LorvaraTORVONIXPointLoad point = (LorvaraTORVONIXPointLoad)l;
 

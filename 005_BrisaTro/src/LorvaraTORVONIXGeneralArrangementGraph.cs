@@ -47,6 +47,11 @@ namespace BrisaTro
             return mainLayer.ToImage(scale);
         }
 
+        public Image ToImage()
+        {
+            return ToImage(1f);
+        }
+
         /// <summary>
         /// Scaling is applied after the full redraw, which ends in zoom-to-fit, so it acts on the
         /// rebuilt content.
@@ -1235,6 +1240,8 @@ namespace BrisaTro
         /// </summary>
         private void OnCanvasClick(object sender, GInputEventArgs e)
         {
+            if (e.PickedElement == null)
+                return;
             if (e.PickedElement == suppWidthDim)
             {
                 if (SetFocus != null)

@@ -88,6 +88,10 @@ namespace TORVONIXReportGenerator
             // Images must exist before Build, because AddImage silently skips any name not yet
             // embedded in Report.
             CreateEmbeddedImages();
+            foreach (TORVONIXReportGenerator.Core.EmbeddedImage image in m_EmbeddedImages.Collection)
+            {
+                Report.AddEmbeddedImage(image);
+            }
             Build();
             stream = new MemoryStream();
             Report.Element.Save(stream);

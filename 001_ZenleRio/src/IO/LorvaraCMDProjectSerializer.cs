@@ -250,7 +250,7 @@ namespace ZenleRio.IO
                 model.ReinforcementData.MeshType = (LorvaraTORVONIXMeshType)this.GetStringValue(xml, "ReinforcementData", "MeshType");
                 model.ReinforcementData.MeshLayer = (LorvaraTORVONIXMeshLayer)this.GetIntValue(xml, "ReinforcementData", "MeshLayer");
                 model.ReinforcementData.MeshCover = this.GetDoubleValue(xml, "ReinforcementData", "MeshCover");
-                model.ReinforcementData.MeshYield = this.GetIntValue(xml, "ReinforcementData", "MeshYield");
+                model.ReinforcementData.MeshYield = this.GetDoubleValue(xml, "ReinforcementData", "MeshYield");
 
                 // Fibre data is only read when the reinforcement type value is 0; for any other
                 // type the fibre fields keep whatever the new model already holds.
@@ -270,7 +270,9 @@ namespace ZenleRio.IO
                         // First() throws if the resource list contains no fibre with ID 4.
                         model.ReinforcementData.FibreType = allFibreTypes.Where(x => x.ID == 4).First();
                     }
-                    model.ReinforcementData.FibreDosage = (LorvaraTORVONIXFibreDosage)this.GetDoubleValue(xml, "ReinforcementData", "FibreDosage");
+                    // FibreDosage is written only when set, so it is read only when present.
+                    if (xml.Element("ReinforcementData").Element("FibreDosage") != null)
+                        model.ReinforcementData.FibreDosage = (LorvaraTORVONIXFibreDosage)this.GetDoubleValue(xml, "ReinforcementData", "FibreDosage");
                 }
             }
         }
@@ -404,16 +406,16 @@ namespace ZenleRio.IO
 
                     // Only the fields of the load's own kind are written; a Type value outside
                     // these three writes the shared fields alone and cannot be read back.
-                    if (load.Type == LorvaraTORVONIXLoad.AdditionalLoadType.ParallelLoad)
+                    if (load.Type == LorvaraTORVONIXLoad.AdditionalLoadType.Parallel)
                     {
                         AdditionalLoad.Add(new XElement("StartDistance", ((LorvaraTORVONIXParallelLoad)load).StartDistance));
                         AdditionalLoad.Add(new XElement("EndDistance", ((LorvaraTORVONIXParallelLoad)load).EndDistance));
                     }
-                    else if (load.Type == LorvaraTORVONIXLoad.AdditionalLoadType.PerpendicularLoad)
+                    else if (load.Type == LorvaraTORVONIXLoad.AdditionalLoadType.Perpendicular)
                     {
                         AdditionalLoad.Add(new XElement("Location", ((LorvaraTORVONIXPerpendicularLoad)load).Location));
                     }
-                    else if (load.Type == LorvaraTORVONIXLoad.AdditionalLoadType.PointLoad)
+                    else if (load.Type == LorvaraTORVONIXLoad.AdditionalLoadType.Point)
                     {
                         AdditionalLoad.Add(new XElement("Length", ((LorvaraTORVONIXPointLoad)load).Length));
                         AdditionalLoad.Add(new XElement("Location", ((LorvaraTORVONIXPointLoad)load).Location));
@@ -441,20 +443,20 @@ namespace ZenleRio.IO
                     LorvaraTORVONIXLoad load = null;
                     // Type text is matched against the enum names as written by ToString on save,
                     // so renaming an enum member breaks older files.
-                    if (type == LorvaraTORVONIXLoad.AdditionalLoadType.ParallelLoad.ToString())
+                    if (type == LorvaraTORVONIXLoad.AdditionalLoadType.Parallel.ToString())
                     {
                         load = new LorvaraTORVONIXParallelLoad();
                         ((LorvaraTORVONIXParallelLoad)load).StartDistance = double.Parse(AdditionalLoad.Element("StartDistance").Value);
                         ((LorvaraTORVONIXParallelLoad)load).EndDistance = double.Parse(AdditionalLoad.Element("EndDistance").Value);
                         model.AdditionalParallelLoads.Add((LorvaraTORVONIXParallelLoad)load);
                     }
-                    else if (type == LorvaraTORVONIXLoad.AdditionalLoadType.PerpendicularLoad.ToString())
+                    else if (type == LorvaraTORVONIXLoad.AdditionalLoadType.Perpendicular.ToString())
                     {
                         load = new LorvaraTORVONIXPerpendicularLoad();
                         ((LorvaraTORVONIXPerpendicularLoad)load).Location = double.Parse(AdditionalLoad.Element("Location").Value);
                         model.AdditionalPerpendicularLoads.Add((LorvaraTORVONIXPerpendicularLoad)load);
                     }
-                    else if (type == LorvaraTORVONIXLoad.AdditionalLoadType.PointLoad.ToString())
+                    else if (type == LorvaraTORVONIXLoad.AdditionalLoadType.Point.ToString())
                     {
                         load = new LorvaraTORVONIXPointLoad();
                         ((LorvaraTORVONIXPointLoad)load).Length = double.Parse(AdditionalLoad.Element("Length").Value);

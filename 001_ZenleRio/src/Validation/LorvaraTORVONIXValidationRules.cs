@@ -614,7 +614,7 @@ namespace ZenleRio.Validation
             }
             foreach (LorvaraTORVONIXPerpendicularLoad loadItem in perpendicularLoads)
             {
-                loadRects.Add(new LorvaraTORVONIXValidationRectangleLoad(loadItem.Number + 2000, 0, 0, loadItem.Location - loadItem.Width / 2, loadItem.Location + loadItem.Width / 2));
+                loadRects.Add(new LorvaraTORVONIXValidationRectangleLoad(loadItem.Number + 2000, width, 0, loadItem.Location - loadItem.Width / 2, loadItem.Location + loadItem.Width / 2));
             }
             for (int i = 0; i <= loadRects.Count - 1; i++)
             {

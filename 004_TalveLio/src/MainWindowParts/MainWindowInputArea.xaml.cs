@@ -304,8 +304,6 @@ namespace TalveLio.MainWindowParts
         return;
       }
 
-      // The CheckBox test matches the exact type, so a click on chkGA, which is a ToggleButton,
-      // always ends up here.
       OpenTab((ToggleButton)sender);
     }
 

@@ -1,4 +1,5 @@
 using TORVONIXReportGenerator.Core;
+using TORVONIXDataModel;
 using TORVONIXReportGenerator.Tables;
 using TORVONIXShared.DataStructure;
 using System;

@@ -1,4 +1,5 @@
 using TORVONIXReportGenerator.Core;
+using TORVONIXDataModel;
 
 namespace TORVONIXReportGenerator.Builders
 {

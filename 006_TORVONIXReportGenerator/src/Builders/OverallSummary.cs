@@ -1,4 +1,5 @@
 using TORVONIXAnalysisOutput;
+using TORVONIXDataModel;
 using TORVONIXReportGenerator.Core;
 using TORVONIXReportGenerator.Tables;
 using TORVONIXShared.DataStructure;

@@ -1,4 +1,5 @@
 using TORVONIXReportGenerator.Core;
+using TORVONIXDataModel;
 using TORVONIXReportGenerator.Tables;
 
 namespace TORVONIXReportGenerator.Builders

@@ -35,7 +35,7 @@ namespace TORVONIXReportGenerator.Builders.BS
                 return;
             }
             // Add a page break
-            reportGenerator.AddPageBreak(BreakLocation.Start);
+            reportGenerator.AddPageBreak(BreakLocation.Start, false);
             reportGenerator.AddHeader1("9.Normal Stage");
             // -------------------------------------
             PrntSpanData(reportGenerator, model);

@@ -8,7 +8,6 @@ using TORVONIXReportGenerator.Core;
 using TORVONIXReportGenerator.Tables;
 using TORVONIXShared;
 using TORVONIXShared.DataStructure;
-using TORVONIXShared.DataStructure.ModelComponent;
 
 namespace TORVONIXReportGenerator.Builders.EC
 {
@@ -28,7 +27,7 @@ namespace TORVONIXReportGenerator.Builders.EC
             // selected, and the construction stage option is on.
             if (!(model.IsAnalysed() && LorvaraReportHelper.Options.PrintingFullOutput)) return;
             if (!LorvaraReportHelper.Options.PrintingConsStage) return;
-            reportGenerator.AddPageBreak();
+            reportGenerator.AddPageBreak(BreakLocation.Start, false);
             reportGenerator.AddHeader1("8.Construction Stage");
 
             PrntEffectiveSpanData(reportGenerator, model);

@@ -1,0 +1,130 @@
+using System;
+using System.Drawing;
+using System.Drawing.Drawing2D;
+using System.IO;
+using System.Linq;
+using TORVONIXDataModel;
+using TORVONIXDataResources;
+using TORVONIXShared;
+using TORVONIXShared.DataStructure;
+using Xunit;
+
+namespace TORVONIX.Tests
+{
+    public class DataResourceTests
+    {
+        private static LorvaraTORVONIXResourceManager RM { get { return LorvaraTORVONIXResourceManager.Instance; } }
+
+        [Fact]
+        public void DefaultProfileIsFoundInBothCodesWithTheEngineProperties()
+        {
+            var d = LorvaraTORVONIXResourceDefaults.Instance;
+            string name = d.FindStringDefault("ProfileName");
+            double thk = d.FindRange("ProfileThk").Default.Value;
+            var bs = RM.FindProfile(name, d.FindStringDefault("ProfileGrade"), thk, LorvaraTORVONIXDesignCode.BS5950);
+            var ec = RM.FindProfile(name, d.FindStringDefault("ProfileGrade"), thk, LorvaraTORVONIXDesignCode.Eurocode);
+
+            Assert.Equal("MetFloor® 60", name);
+            Assert.Equal(60, bs.deck_h);
+            Assert.Equal(thk, bs.deck_tn);
+            Assert.True(bs.deck_t < bs.deck_tn && bs.deck_ap > 0 && bs.deck_Ix > 0 && bs.deck_MrP > 0 && bs.deck_Pw > 0 && bs.deck_Mr > 0);
+            Assert.Equal(350, bs.deck_FibreDataRefYield);
+            Assert.True(ec.deck_TauuRd > 0 && ec.deck_MplRd > ec.deck_MfRd && ec.webcrushUF > 0);
+            Assert.Equal(bs.deck_ap, ec.deck_ap);
+        }
+
+        [Fact]
+        public void GatedGradesAreNotOfferedWithoutAKey()
+        {
+            Assert.Equal(new[] { "350" }, RM.GetApplicableeProfileGrades(LorvaraTORVONIXDesignCode.BS5950, "MetFloor® 60"));
+            Assert.Null(RM.FindProfile("MetFloor® 60", "450", 1.2, LorvaraTORVONIXDesignCode.Eurocode));
+            Assert.Throws<NotSupportedException>(() => RM.FindProfile(LorvaraTORVONIXDesignCode.BS5950, "MetFloor® 80", 1.2, "500"));
+            Assert.Equal(new[] { 0.9, 1.0, 1.2 }, RM.GetApplicableeProfileThks(LorvaraTORVONIXDesignCode.BS5950, "MetFloor® 55", "350"));
+        }
+
+        [Fact]
+        public void DefaultsGiveTheValueAndRangeOfAKey()
+        {
+            var r = LorvaraTORVONIXResourceDefaults.Instance.FindRange("BS5950_NW_WetDensity");
+            Assert.Equal(2400, r.Default);
+            Assert.Equal(2200, r.Min);
+            Assert.Equal(2500, r.Max);
+            Assert.Null(r.MinEq);
+            Assert.Equal("kg/m³", r.Unit);
+            Assert.Equal("kN/m²", LorvaraTORVONIXResourceDefaults.Instance.FindRange("ImposedLoad").Unit);
+            Assert.Same(r, LorvaraTORVONIXResourceDefaults.Instance.FindRange("BS5950_NW_WetDensity"));
+            Assert.Throws<NullReferenceException>(() => LorvaraTORVONIXResourceDefaults.Instance.FindRange("NoSuchKey"));
+        }
+
+        [Fact]
+        public void FibreTableHoldsAHeaderForTheProfileAndItsCurve()
+        {
+            var profile = RM.FindProfile("MetFloor® 80", "350", 1.0, LorvaraTORVONIXDesignCode.BS5950);
+            string[] lines;
+            using (var reader = new StreamReader(RM.GetFibreStream(profile.ProductName, 35)))
+                lines = reader.ReadToEnd().Split(new[] { '\n' }, StringSplitOptions.RemoveEmptyEntries);
+
+            int header = Array.FindIndex(lines, l => l == "MetFloor80,150,90,1.0,LW,35,350");
+            Assert.True(header >= 0);
+            Assert.Equal((float)profile.deck_tn, Convert.ToSingle(lines[header].Split(',')[3]));
+            var curve = lines.Skip(header + 1).TakeWhile(l => l.Split(',').Length == 5).Select(l => l.Split(',').Select(float.Parse).ToArray()).ToList();
+            Assert.True(curve.Count > 2 && curve.First()[1] < 0 && curve.Last()[1] > 0);
+            Assert.True(curve.Zip(curve.Skip(1), (a, b) => a[0] < b[0]).All(x => x));
+            Assert.Throws<ApplicationException>(() => RM.GetFibreStream(profile.ProductName, 40));
+        }
+
+        [Theory]
+        [InlineData(55, 51)]
+        [InlineData(80, 80)]
+        public void DeckShapeIsReadByLineAndArcRecords(double depth, float rib)
+        {
+            // as the cross-section drawing reads it
+            var path = new GraphicsPath();
+            int arcs = 0;
+            using (var reader = new StreamReader(RM.GetDxfStream(depth.ToString())))
+            {
+                while (reader.Peek() >= 0)
+                {
+                    string[] f = reader.ReadLine().Split(',');
+                    var part = new GraphicsPath();
+                    if (f[0] == "Line")
+                        part.AddLine(float.Parse(f[1]), float.Parse(f[2]), float.Parse(f[3]), float.Parse(f[4]));
+                    if (f[0] == "Arc")
+                    {
+                        part.AddArc(float.Parse(f[1]), float.Parse(f[2]), float.Parse(f[3]), float.Parse(f[3]), float.Parse(f[4]), float.Parse(f[5]));
+                        arcs++;
+                    }
+                    path.AddPath(part, false);
+                }
+            }
+            RectangleF bounds = path.GetBounds();
+            Assert.Equal(500, bounds.Width - 1, 1);
+            Assert.Equal(-rib, bounds.Top, 1);
+            Assert.Equal(0, bounds.Bottom, 1);
+            Assert.Equal(depth == 55 ? 4 : 0, arcs);
+        }
+
+        [Fact]
+        public void ReportImagesAndFibreTypesLoad()
+        {
+            using (Bitmap logo = LorvaraTORVONIXResourceManager.TORVONIX_Logo3())
+                Assert.True(logo.Width > 0);
+            foreach (string name in RM.GetApplicableeProfiles(LorvaraTORVONIXDesignCode.Eurocode))
+                foreach (double thk in RM.GetApplicableeProfileThks(LorvaraTORVONIXDesignCode.Eurocode, name, "350"))
+                    using (var thumb = new Bitmap(LorvaraTORVONIXSharedFun.GetResourceStream(string.Format("TORVONIXStyle;component/images/MetFloor{0}_{1:00}l.gif", LorvaraTORVONIXResHelper.GetProfileDepth(name), thk * 10))))
+                        Assert.True(thumb.Width > 0);
+            Assert.Contains(LorvaraTORVONIXResourceManager.LoadFibreTypeData(), f => f.ID == 4);
+            Assert.Equal(140, RM.GetFireData().Count);
+        }
+
+        [Fact]
+        public void NewModelsCountAsNeitherPassedNorFailed()
+        {
+            var project = new LorvaraTORVONIXProject();
+            project.Models.Add(new LorvaraTORVONIXModelData());
+            project.Models.Add(new LorvaraTORVONIXModelData { AnalysisStatus = LorvaraTORVONIXAnalysisStatus.Failed });
+            Assert.Equal(0, project.PassedModels);
+            Assert.Equal(1, project.FailedModels);
+        }
+    }
+}
