@@ -1,4 +1,5 @@
 using System.Collections.ObjectModel;
+using TORVONIXShared;
 using TORVONIXShared.DataStructure;
 
 namespace TORVONIXDataModel
@@ -7,9 +8,14 @@ namespace TORVONIXDataModel
     /// One calculation of a project: its identity, design code and every input part, the three
     /// additional load lists and the last analysis result.
     /// </summary>
-    public class LorvaraTORVONIXModelData
+    public class LorvaraTORVONIXModelData : LorvaraTORVONIXNotifyPropertyObserver
     {
-        public string Name { get; set; }
+        private string name;
+        public string Name
+        {
+            get { return name; }
+            set { name = value; OnPropertyChanged("Name"); }
+        }
         public string GUID { get; set; }
         public string Index { get; set; }
 
@@ -45,7 +51,7 @@ namespace TORVONIXDataModel
         public bool Report
         {
             get { return EnvironmentSettings.Report; }
-            set { EnvironmentSettings.Report = value; }
+            set { EnvironmentSettings.Report = value; OnPropertyChanged("Report"); }
         }
 
         public LorvaraTORVONIXModelData()

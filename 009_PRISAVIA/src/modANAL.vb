@@ -312,6 +312,8 @@ errorhandler:
             'concrete above the deck plus the ribs between the webs (trough at the bottom, crest gap at the top)
             Slab.Vcd = (Slab.h - Deck.h) / 1000 + Deck.h / 1000 * (Deck.wtr + Deck.st - Deck.wcr) / (2 * Deck.st)
         End If
+        'gross concrete area per metre width (mm2/m), for the minimum mesh
+        Slab.AcGross = Slab.Vcd * 1000000.0
         lLoad.dlc_no_ponding_unfact = Slab.Vcd * Slab.rhoW * 9.81 / 1000
         lLoad.ssd = Slab.hs / 1000 * Slab.RhoS * 9.81 / 1000
         getReinfMass(reinft)

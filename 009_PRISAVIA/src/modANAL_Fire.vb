@@ -192,7 +192,6 @@ errorhandler:
     Private Sub FireFibreABF(ByRef FAIL As Boolean, ByVal cont As en_SlabContinuity)
         Dim onSimpleSpan As Boolean
 
-        ReDim LA(DataPts), Mod_DForce(DataPts), Mod_DMom(DataPts), Mod_Mom(DataPts)
         Single_Span = (SpanType = spanType_index.stSINGLE)
         Fire.FibreSpan = Fire.Span1 + Fire.Span2
         ' The same test ABF uses to choose ssdesign, where no support moment is found.

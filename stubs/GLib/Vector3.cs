@@ -23,7 +23,6 @@ namespace GLib
 
         public double X { get { return m_X; } set { m_X = value; } }
         public double Y { get { return m_Y; } set { m_Y = value; } }
-        public double Z { get { return m_Z; } set { m_Z = value; } }
         public bool Valid { get { return !m_Invalid; } }
 
         public double Magnitude { get { return Math.Sqrt(m_X * m_X + m_Y * m_Y); } }
@@ -64,14 +63,9 @@ namespace GLib
             return Math.Atan2(a.X * b.Y - a.Y * b.X, a.X * b.X + a.Y * b.Y);
         }
 
-        public static Vector3 operator +(Vector3 a, Vector3 b) { return new Vector3(a.X + b.X, a.Y + b.Y, a.Z + b.Z); }
-        public static Vector3 operator -(Vector3 a, Vector3 b) { return new Vector3(a.X - b.X, a.Y - b.Y, a.Z - b.Z); }
-        public static Vector3 operator *(Vector3 a, double s) { return new Vector3(a.X * s, a.Y * s, a.Z * s); }
-        public static Vector3 operator /(Vector3 a, double s) { return new Vector3(a.X / s, a.Y / s, a.Z / s); }
-
-        public override string ToString()
-        {
-            return Valid ? "(" + m_X + ", " + m_Y + ")" : "(invalid)";
-        }
+        public static Vector3 operator +(Vector3 a, Vector3 b) { return new Vector3(a.X + b.X, a.Y + b.Y, a.m_Z + b.m_Z); }
+        public static Vector3 operator -(Vector3 a, Vector3 b) { return new Vector3(a.X - b.X, a.Y - b.Y, a.m_Z - b.m_Z); }
+        public static Vector3 operator *(Vector3 a, double s) { return new Vector3(a.X * s, a.Y * s, a.m_Z * s); }
+        public static Vector3 operator /(Vector3 a, double s) { return new Vector3(a.X / s, a.Y / s, a.m_Z / s); }
     }
 }

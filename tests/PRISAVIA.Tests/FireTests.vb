@@ -49,7 +49,7 @@ Public Class FireTests
     End Function
 
     Private Shared Sub Near(ByVal expected As Double, ByVal actual As Double)
-        Assert.True(Math.Abs(expected - actual) <= 0.005 * Math.Abs(expected) + 0.001, "expected " & expected & ", got " & actual)
+        Assert.True(Math.Abs(expected - actual) <= 0.001 * Math.Abs(expected) + 0.0001, "expected " & expected & ", got " & actual)
     End Sub
 
     ' Ma = (SLW + FIL1 + FIL2)·Leff²/8 with Leff = max(3 - 0.1, 3 - 0.15) = 2.9 m, and UF = Ma/Mr.
@@ -133,15 +133,41 @@ Public Class FireTests
         e.bar_yr = 30
         e.fire_prdmax = 30
         AddFibreTable(e)
-        For i As Integer = 1 To 6
-            e.addFireData(50, 50, 50, 50, 50, 50, 50, 50, 50, 50)
-        Next
+        AddUniformFireTable(e)
         Assert.True(e.analyse(), e.Error_Message)
         Assert.False(e.Out_fibre)
         Near(12.5495, e.fire_Msag)
         Near(5.07636, e.fire_Mhog)
         Near(14.9801, e.fire_Mr)
         Near(e.fire_Ma / e.fire_Mr, e.ufs_mm)
+    End Sub
+
+    ''' <summary>
+    ''' Bar diameter to be calculated (1) under the fire engineering method: the smallest bar whose
+    ''' fire check passes. With A193 over the support the end span carries 6.09 kNm/m with a 6 mm
+    ''' bar and 8.67 kNm/m with an 8 mm bar, against a fire free moment of about 7.4 kNm/m.
+    ''' </summary>
+    <Fact>
+    Public Sub BS_minimum_bar_for_fire()
+        Dim e = NewSlab(0, 60)
+        e.fire_Meth = 1
+        e.lLoad_ilo = 2.5F
+        e.bar_dia = 1
+        e.bar_yr = 30
+        AddUniformFireTable(e)
+        Assert.True(e.analyse(), e.Error_Message)
+        Assert.Equal("8", e.bar_CalculatedBar)
+        Near(5.59723, e.fire_Msag)
+        Near(8.67475, e.fire_Mr)
+        Near(e.fire_Ma / e.fire_Mr, e.ufs_mm)
+    End Sub
+
+    ' Fire temperature table rows 1-6 (0, 30 and 60 minutes, normal and lightweight concrete),
+    ' 500 °C at every depth; the engine stores the values times 10.
+    Private Shared Sub AddUniformFireTable(ByVal e As PRISAVIA.PRISAVIA_DLL.PRISAVIA)
+        For i As Integer = 1 To 6
+            e.addFireData(50, 50, 50, 50, 50, 50, 50, 50, 50, 50)
+        Next
     End Sub
 
     Private Shared Sub AddFibreTable(ByVal e As PRISAVIA.PRISAVIA_DLL.PRISAVIA)

@@ -9,6 +9,7 @@ using TORVONIXAnalysisOutput;
 using TORVONIXDataModel;
 using TORVONIXShared.DataStructure;
 using Xunit;
+using ZenleRio.UIControllers;
 
 namespace TORVONIX.Tests
 {
@@ -18,26 +19,21 @@ namespace TORVONIX.Tests
     /// </summary>
     public class DrawingTests
     {
+        /// <summary>
+        /// A new calculation from the defaults, with the few inputs the drawings are checked
+        /// against set explicitly.
+        /// </summary>
         private static LorvaraTORVONIXModelData Model()
         {
-            var m = new LorvaraTORVONIXModelData();
-            m.DesignCode = LorvaraTORVONIXDesignCode.Eurocode;
+            var m = LorvaraTORVONIXModelFactory.CreateModel("Calculation 1", LorvaraTORVONIXCurVersion.TORVONIX, LorvaraTORVONIXLocale.UK, LorvaraTORVONIXDesignCode.Eurocode);
             m.ProfileData.Name = "MetFloor60";
-            m.ProfileData.Thk = 0.9;
             m.SlabData.Depth = 150;
-            m.SlabData.Continuity = LorvaraTORVONIXSlabContinuity.Convert(0);
             m.BarData.Diameter = LorvaraTORVONIXBarDiameter._12;
             m.BarData.AxisDistance = 30;
             m.ReinforcementData.ReinforcementType = LorvaraTORVONIXReinforcementType.Mesh;
-            m.ReinforcementData.MeshType = LorvaraTORVONIXMeshType.A142;
-            m.ReinforcementData.MeshLayer = LorvaraTORVONIXMeshLayer.Single;
-            m.ReinforcementData.MeshCover = 25;
-            m.StutData.Diameter = LorvaraTORVONIXStudDiameter._19;
             m.SpanData.SpanType = LorvaraTORVONIXSpanType.SINGLESPAN;
             m.SpanData.SpanLength1 = 6;
-            m.SpanData.SupportWidth = 200;
-            m.SpanData.DeckPropWidth = 100;
-            m.SpanData.DeckProppingNumber = LorvaraTORVONIXDeckProppingNumber.NOPROPS;
+            m.SlabData.Continuity = LorvaraTORVONIXSlabContinuity.Convert(0);
             return m;
         }
 

@@ -246,7 +246,7 @@ namespace ZenleRio.IO
             {
                 model.ReinforcementData.ReinforcementType = (LorvaraTORVONIXReinforcementType)this.GetIntValue(xml, "ReinforcementData", "ReinforcementType");
                 // MeshType and ConcreteGrade are restored from their string text, while the other
-                // reinforcement fields are restored from integers.
+                // reinforcement fields are restored from numbers.
                 model.ReinforcementData.MeshType = (LorvaraTORVONIXMeshType)this.GetStringValue(xml, "ReinforcementData", "MeshType");
                 model.ReinforcementData.MeshLayer = (LorvaraTORVONIXMeshLayer)this.GetIntValue(xml, "ReinforcementData", "MeshLayer");
                 model.ReinforcementData.MeshCover = this.GetDoubleValue(xml, "ReinforcementData", "MeshCover");

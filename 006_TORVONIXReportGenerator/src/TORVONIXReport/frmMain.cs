@@ -34,12 +34,15 @@ namespace TORVONIXReport
 
             LorvaraTORVONIXProjectController controller = new LorvaraTORVONIXProjectController(null, null);
             controller.OpenProject(fileName, false);
-            // Each calculation is analysed in turn as the active one; AnalyseAllModels would skip
-            // calculations that are invalid or not yet visited.
+            // Each valid calculation is analysed in turn as the active one, as the main window does;
+            // AnalyseAllModels would also skip calculations whose input pages were not all visited.
             foreach (LorvaraTORVONIXModelData model in controller.Models.ToList())
             {
                 controller.ActiveModel = model;
-                controller.AnalyseActiveModel();
+                bool isValid, isFinished, hasWarnings;
+                controller.CanAnalyseActiveModel(out isValid, out isFinished, out hasWarnings);
+                if (isValid)
+                    controller.AnalyseActiveModel();
             }
 
             LorvaraReportHelper.Options = new LorvaraTORVONIXReportingOptions

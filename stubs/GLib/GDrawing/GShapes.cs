@@ -204,7 +204,8 @@ namespace GLib.GDrawing.GElement
 
         internal override bool HitSelf(Vector3 p, double tol)
         {
-            if (IsFilled)
+            // A closed outline is hit inside as well, filled or not.
+            if (Closed)
             {
                 using (GraphicsPath path = BuildPath())
                 {
