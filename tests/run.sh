@@ -2,7 +2,7 @@
 # Builds the whole solution and runs every test assembly under Mono (xvfb for the WinForms controls).
 set -e
 cd "$(dirname "$0")/.."
-dotnet build TORVONIX.sln -nologo -v q
+dotnet build TORVONIX.sln -nologo -v q -clp:ErrorsOnly
 RUNNER="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 export MONO_IOMAP=all
 rm -rf TestResults; mkdir -p TestResults

@@ -198,7 +198,6 @@ errorhandler:
         onSimpleSpan = SpanType = spanType_index.stSINGLE Or Fire.Span1 < 3000 And (Fire.Span1 / Slab.h) < 16 Or Fire.Span2 < 3000 And (Fire.Span2 / Slab.h) < 16
 
         ABF(FAIL)
-        If FAIL Then Exit Sub
         Out_fibre = True
 
         If Pass Then
@@ -209,8 +208,11 @@ errorhandler:
             Fire.UF1 = 2.99
             Fire.UF2 = 2.99
         End If
-        Fire.UF_bond = FibreAppliedShear / FibreShearBondCapacity
-        FibreBondUnityFactor = Fire.UF_bond
+        If Not onSimpleSpan Then
+            ' ABF reports the shear bond of the continuous slab only.
+            Fire.UF_bond = FibreAppliedShear / FibreShearBondCapacity
+            FibreBondUnityFactor = Fire.UF_bond
+        End If
 
         Fire.Msag = -Min_mom / 1000000.0#
         Fire.Mhog = Max_mom / 1000000.0#

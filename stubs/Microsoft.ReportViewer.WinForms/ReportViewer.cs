@@ -1,5 +1,5 @@
 // Stand-in for Microsoft.Reporting.WinForms.ReportViewer (Microsoft ReportViewer WinForms control).
-// The renderer is not rebuilt: RefreshReport shows the loaded report definition as text.
+// The renderer is not rebuilt: RefreshReport shows the loaded report definition as text, line by line.
 using System.Windows.Forms;
 
 namespace Microsoft.Reporting.WinForms
@@ -20,16 +20,17 @@ namespace Microsoft.Reporting.WinForms
     public class ReportViewer : UserControl
     {
         private readonly LocalReport m_LocalReport = new LocalReport();
-        private readonly TextBox m_Text = new TextBox();
+        /// <summary>
+        /// One line of the definition per item: a list draws only the visible lines, where a
+        /// multiline TextBox under Mono measures every character of the embedded image data.
+        /// </summary>
+        private readonly ListBox m_Lines = new ListBox();
 
         public ReportViewer()
         {
-            m_Text.Multiline = true;
-            m_Text.ReadOnly = true;
-            m_Text.WordWrap = false;
-            m_Text.ScrollBars = ScrollBars.Both;
-            m_Text.Dock = DockStyle.Fill;
-            Controls.Add(m_Text);
+            m_Lines.IntegralHeight = false;
+            m_Lines.Dock = DockStyle.Fill;
+            Controls.Add(m_Lines);
         }
 
         public LocalReport LocalReport
@@ -52,8 +53,10 @@ namespace Microsoft.Reporting.WinForms
 
         public void RefreshReport()
         {
-            // A multiline TextBox breaks lines at "\r\n" only.
-            m_Text.Text = (m_LocalReport.ReportDefinition ?? "").Replace("\r\n", "\n").Replace("\n", "\r\n");
+            m_Lines.BeginUpdate();
+            m_Lines.Items.Clear();
+            m_Lines.Items.AddRange((m_LocalReport.ReportDefinition ?? "").Replace("\r\n", "\n").Split('\n'));
+            m_Lines.EndUpdate();
         }
     }
 }

@@ -147,7 +147,8 @@ Public Class NormalStageTests
 
     ''' <summary>
     ''' The diagrams follow the analysis: midspan moment, end shear and midspan deflection under
-    ''' BS (51 points, and 21 points through interpolation with a point load) and the Eurocodes.
+    ''' BS (51 points, and 21 points through interpolation with a point load) and the Eurocodes,
+    ''' also after the stages have been printed again (printCS clears the results, printNS redoes them).
     ''' </summary>
     <Theory>
     <InlineData(0, 51, False)>
@@ -158,6 +159,8 @@ Public Class NormalStageTests
         Dim e = NewSlab(code)
         If pointLoad Then e.addPointLoad(0, 20, 100, 0, 1450, 100)
         Assert.True(e.analyse(), e.Error_Message)
+        Assert.True(e.printCS(), e.Error_Message)
+        Assert.True(e.printNS(), e.Error_Message)
         Assert.True(e.CalcGraphics(n), e.Error_Message)
         Dim mid As Integer = (n + 1) \ 2
         Near(1.45, e.Position(mid))

@@ -17,13 +17,15 @@ namespace TORVONIX.Tests
         {
             var designCode = code == 0 ? LorvaraTORVONIXDesignCode.BS5950 : LorvaraTORVONIXDesignCode.Eurocode;
             var model = LorvaraTORVONIXModelFactory.CreateModel("Calculation 1", LorvaraTORVONIXCurVersion.TORVONIX, LorvaraTORVONIXLocale.UK, designCode);
-            model.ReinforcementData.ReinforcementType = LorvaraTORVONIXReinforcementType.Mesh; // the user's choice
+            // the user's choices; the mesh + deck method needs the mesh continuous over a support
+            model.ReinforcementData.ReinforcementType = LorvaraTORVONIXReinforcementType.Mesh;
+            model.SlabData.Continuity = LorvaraTORVONIXSlabContinuity.ENDSPAN;
 
             LorvaraCMFGDAOutput output = new LorvaraCMFGDAController().Analyse(model);
 
             var uf = Assert.Single(output.FireStage.UnityFactors);
             Assert.Equal(LorvaraTORVONIXUnityFactorType.Fire, uf.Type);
-            Assert.True(output.fire_Mr > 0, string.Format("Ma={0} Mr={1} Ms={2} Mh={3} meth={4} cont={5} bar={6} mesh={7} prd={8} err={9} uf={10}", output.fire_Ma, output.fire_Mr, output.fire_Msag, output.fire_Mhog, model.DesignSettings.FireDesignMethod, model.SlabData.Continuity, model.BarData.Diameter, model.ReinforcementData.MeshType, model.DesignSettings.FireResistancePeriod, output.ErrorMessage, uf.Value));
+            Assert.True(output.fire_Mr > 0);
             Assert.True(uf.Value > 0);
             Assert.Equal(output.fire_Ma / output.fire_Mr, uf.Value, 4);
         }

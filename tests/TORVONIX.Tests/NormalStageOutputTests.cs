@@ -1,0 +1,40 @@
+using System;
+using System.Linq;
+using TORVONIXAnalysisOutput;
+using TORVONIXShared.DataStructure;
+using Xunit;
+using ZenleRio;
+using ZenleRio.UIControllers;
+
+namespace TORVONIX.Tests
+{
+    /// <summary> The normal stage of a default calculation, from the controller to the analysis output </summary>
+    public class NormalStageOutputTests
+    {
+        [Theory]
+        [InlineData(0)]
+        [InlineData(1)]
+        public void NormalStageReachesTheOutput(int code)
+        {
+            var designCode = code == 0 ? LorvaraTORVONIXDesignCode.BS5950 : LorvaraTORVONIXDesignCode.Eurocode;
+            var model = LorvaraTORVONIXModelFactory.CreateModel("Calculation 1", LorvaraTORVONIXCurVersion.TORVONIX, LorvaraTORVONIXLocale.UK, designCode);
+
+            model.ReinforcementData.ReinforcementType = LorvaraTORVONIXReinforcementType.Mesh;
+
+            LorvaraCMFGDAOutput output = new LorvaraCMFGDAController().Analyse(model);
+
+            Func<LorvaraTORVONIXUnityFactorType, double> uf = t => output.NormalStage.UnityFactors.Single(u => u.Type == t).Value;
+            Assert.True(output.ns_Map > 0 && output.ns_MrP > 0);
+            Assert.True(output.ns_Vr > 0);
+            Assert.True(output.ns_Map / output.ns_MrP <= uf(LorvaraTORVONIXUnityFactorType.SlabBending) + 1e-4);
+            Assert.Equal(output.ns_Va / output.ns_Vr, uf(LorvaraTORVONIXUnityFactorType.SlabVerticalShear), 4);
+            double imposed = output.ServiceabilityStage.UnityFactors.Single(u => u.Type == LorvaraTORVONIXUnityFactorType.ImposedDef).Value;
+            Assert.Equal(output.ns_def / Math.Min(output.slab_Leff * 1000 / output.lLoad_idL, output.lLoad_idLA), imposed, 4);
+
+            // the moment diagram peaks (sagging negative) at the design moment, the deflection at the total deflection
+            Assert.Equal(51, output.BendingMomentDiagramData.Yi.Count);
+            Assert.Equal(-output.ns_Map, output.BendingMomentDiagramData.MinY, 2);
+            Assert.Equal(-(output.ns_def + output.ns_defA + output.ns_defpr), output.DeflectionDiagramData.MinY, 2);
+        }
+    }
+}

@@ -1,0 +1,95 @@
+using System.Data;
+using System.IO;
+using System.Linq;
+using System.Xml.Linq;
+using Microsoft.Reporting.WinForms;
+using TORVONIXDataModel;
+using TORVONIXReportGenerator;
+using TORVONIXShared.DataStructure;
+using ZenleRio.UIControllers;
+using Xunit;
+
+namespace TORVONIX.Tests
+{
+    public class ReportTests
+    {
+        private static readonly XNamespace Rdl = "http://schemas.microsoft.com/sqlserver/reporting/2010/01/reportdefinition";
+
+        private static LorvaraTORVONIXReportingOptions Options(bool fullOutput)
+        {
+            return new LorvaraTORVONIXReportingOptions
+            {
+                Precision = 2, PrintingFullOutput = fullOutput, PrintingConsStage = true, PrintingNormalStage = true,
+                PrintingGraphs = true, PrintingTabular = true, PrintingAddLoadDia = true, PrintingSlabDrawing = true,
+                PrintingGADrawing = true, PrintingProfileDetails = true
+            };
+        }
+
+        /// <summary> An analysed BS 5950 calculation, an unanalysed one, and an analysed Eurocode one. </summary>
+        private static LorvaraTORVONIXReportGenerator Generator(LocalReport localReport)
+        {
+            LorvaraTORVONIXProjectController bs = new LorvaraTORVONIXProjectController(null, null);
+            bs.CreateNewProject();
+            bs.DesignCode = LorvaraTORVONIXDesignCode.BS5950;
+            bs.ReinforcementType = LorvaraTORVONIXReinforcementType.Mesh;
+            bs.AnalyseActiveModel();
+            bs.AddNewModel("Calculation 2");
+            LorvaraTORVONIXProjectController ec = new LorvaraTORVONIXProjectController(null, null);
+            ec.CreateNewProject();
+            ec.DesignCode = LorvaraTORVONIXDesignCode.Eurocode;
+            ec.ReinforcementType = LorvaraTORVONIXReinforcementType.Mesh;
+            ec.AnalyseActiveModel();
+            return new LorvaraTORVONIXReportGenerator(localReport)
+            {
+                Project = bs.Project,
+                FileName = "Test.cmfx",
+                ReportedModels = new[] { bs.Models[0], bs.Models[1], ec.Models[0] }
+            };
+        }
+
+        [Fact]
+        public void ReportHasOneSectionPerAnalysedCalculationWithTablesBoundToTheirData()
+        {
+            LorvaraReportHelper.Options = Options(true);
+            LocalReport localReport = new LocalReport();
+            LorvaraTORVONIXReportGenerator gen = Generator(localReport);
+            gen.Run();
+
+            XDocument doc = XDocument.Parse(localReport.ReportDefinition);
+            Assert.Equal(2, doc.Descendants(Rdl + "ReportSection").Count());
+            string[] dataSets = doc.Descendants(Rdl + "DataSet").Select(d => (string)d.Attribute("Name")).ToArray();
+            Assert.Equal(dataSets, localReport.DataSources.Select(s => s.Name).ToArray());
+            Assert.All(doc.Descendants(Rdl + "DataSetName"), n => Assert.Contains(n.Value, dataSets));
+            // the calculation details table of each section states its design standard
+            string[] cells = localReport.DataSources.SelectMany(s => ((DataTable)s.Value).Rows.Cast<DataRow>())
+                .SelectMany(r => r.ItemArray).OfType<string>().ToArray();
+            Assert.Contains(LorvaraTORVONIXDesignCode.BS5950.Label, cells);
+            Assert.Contains(LorvaraTORVONIXDesignCode.Eurocode.Label, cells);
+        }
+
+        [Fact]
+        public void ImagesAreEmbeddedAsTheOptionsSay()
+        {
+            LorvaraTORVONIXReportGenerator gen = Generator(new LocalReport());
+            MemoryStream stream;
+            ReportDataSource[] sources;
+
+            LorvaraReportHelper.Options = Options(true);
+            gen.GenerateReport(out stream, out sources);
+            XDocument doc = XDocument.Load(stream);
+            string[] embedded = doc.Descendants(Rdl + "EmbeddedImage").Select(i => (string)i.Attribute("Name")).ToArray();
+            string guid = LorvaraReportHelper.CLSCompliant(gen.ReportedModels[0].GUID.ToString());
+            Assert.Contains("GAImg" + guid, embedded);
+            Assert.Contains("MomentDiaImg" + guid, embedded);
+            Assert.All(doc.Descendants(Rdl + "Image"), i => Assert.Contains(i.Element(Rdl + "Value").Value, embedded));
+            Assert.Contains(doc.Descendants(Rdl + "Image"), i => i.Element(Rdl + "Value").Value == "GAImg" + guid);
+
+            // without full output only the two logos are embedded
+            LorvaraReportHelper.Options = Options(false);
+            gen.GenerateReport(out stream, out sources);
+            doc = XDocument.Load(stream);
+            Assert.Equal(new[] { LorvaraReportHelper.TORVONIX_Logo3, LorvaraReportHelper.LORVARA_ReportLogo },
+                doc.Descendants(Rdl + "EmbeddedImage").Select(i => (string)i.Attribute("Name")));
+        }
+    }
+}
