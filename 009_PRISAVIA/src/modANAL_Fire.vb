@@ -41,7 +41,7 @@ Partial Module modANAL
         Else
             If typeofdeck = typeofdeck_index.Deep_Deck Then
                 Fire225(fc, slabdepth, barpy, meshpy, conc_type, fr, mesh_area, bardia, barpos, cover, msag, mhog)
-            ElseIf Fire.Meth = stSimple Then
+            ElseIf typeofdeck = typeofdeck_index.CF100_Deck Then
                 Fire210(fc, slabdepth, barpy, meshpy, conc_type, fr, mesh_area, bardia, barpos, cover, msag, mhog)
             Else
                 Dim dd As String = Deck.Name
@@ -54,8 +54,9 @@ Partial Module modANAL
                 Dim deckpy As Single = FireDeckYield()
                 Dim prp As String = FirePropped()
                 Dim det As String = IIf(FireDeckDetail() = en_deck_detail.detA, "A", "B")
-                ' Bar in the ribs; hogging from the mesh only over a continuous support.
-                Dim design_option As Single = IIf(cont = en_SlabContinuity.scSingle, 1, 2)
+                ' Simple method: mesh and deck (P056), the bar not counted. Fire engineering: bar in
+                ' the ribs; hogging from the mesh only over a continuous support.
+                Dim design_option As Single = IIf(Fire.Meth = stSimple, 3, IIf(cont = en_SlabContinuity.scSingle, 1, 2))
                 Dim xoverd As Single = FireXoverD
                 Dim onceFlag As Integer = 0
                 FireShallow(dd, deckht, trug, bot, ttx, top, det, tdeck, fr, conc_type, slabdepth, mesh_area, cover, bardia, barpos, barpy, meshpy, fc, deckpy, prp, design_option, msag, mhog, xoverd, xoverd, onceFlag)

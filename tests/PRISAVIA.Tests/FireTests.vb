@@ -63,15 +63,16 @@ Public Class FireTests
     End Sub
 
     ''' <summary>
-    ''' BS 5950 simple method (Fire210): bar force in the rib at the fitted rib temperature, mesh
-    ''' hogging from the concrete block in the rib; an end span carries M0 with
-    ''' M0 - Mh/2 + Mh²/(16·M0) = Ms.
+    ''' BS 5950 simple method (P056 mesh and deck, FireShallow): the 12 mm bar is not counted. At
+    ''' 500 °C the A193 mesh keeps 0.67 (64.66 kN/m) and the deck 0.12 of 350 (43.85 kN/m), so
+    ''' Msag = 64.66·(20 - 1.81) + 43.85·(130 - 1.81 - 27.98) = 5.571; the mesh over the support
+    ''' gives Mhog; an end span carries M0 with M0 - Mh/2 + Mh²/(16·M0) = Ms.
     ''' </summary>
     <Theory>
-    <InlineData(60.0F, 11.058, 3.4599, 12.7292)>
-    <InlineData(120.0F, 1.72896, 0.93557, 2.17155)>
+    <InlineData(60.0F, 5.57089, 6.82658, 8.64735)>
     Public Sub BS_mesh_slab_simple_method(ByVal prd As Single, ByVal msag As Double, ByVal mhog As Double, ByVal mr As Double)
         Dim e = NewSlab(0, prd)
+        AddUniformFireTable(e)
         Assert.True(e.analyse(), e.Error_Message)
         Near(msag, e.fire_Msag)
         Near(mhog, e.fire_Mhog)

@@ -16,6 +16,8 @@ Public Class NormalStageTests
         If code = 0 Then
             e.fire_Meth = 0
             e.psf_FIRE = 1.0F : e.psf_dead = 1.4F : e.psf_live = 1.6F : e.psf_sdead = 1.4F
+            ' the BS fire check reads the temperature table: 500 °C, rows 0 to 60 minutes
+            For i As Integer = 1 To 6 : e.addFireData(50, 50, 50, 50, 50, 50, 50, 50, 50, 50) : Next
         Else
             e.fire_EuroMeth = 1
             e.Europsf_gamma_G = 1.35F : e.Europsf_gamma_Q = 1.5F : e.Europsf_xi = 0.925F
