@@ -46,7 +46,7 @@ namespace BrisaTro
                 g.SmoothingMode = SmoothingMode.AntiAlias;
                 g.DrawRectangle(Pens.Gray, plot.X, plot.Y, plot.Width, plot.Height);
                 g.DrawLine(Pens.Black, plot.Left, py(0), plot.Right, py(0));
-                g.DrawString(unit, font, Brushes.Black, 4, top);
+                g.DrawString(unit, font, Brushes.Black, 4, 2);
                 g.DrawString("m", font, Brushes.Black, plot.Right - 10, plot.Bottom + 18);
                 g.DrawString(minX.ToString("0.##", CultureInfo.InvariantCulture), font, Brushes.Black, plot.Left, plot.Bottom + 4);
                 g.DrawString(maxX.ToString("0.##", CultureInfo.InvariantCulture), font, Brushes.Black, plot.Right - 20, plot.Bottom + 4);

@@ -84,7 +84,6 @@ errorhandler:
         meta = MetaPropertyExtender.GetMetaProperty(PrisaviaProject, "web_crushing_combined_uf")
         If meta IsNot Nothing Then webcrushUF = CSng(meta) Else webcrushUF = 1
 
-        ReDim NS.xi(nPoints), NS.Mi(nPoints), NS.Vi(nPoints), NS.defii(nPoints), NS.defAi(nPoints), NS.defDi(nPoints)
         ReDim LA(DataPts), Mod_DForce(DataPts), Mod_DMom(DataPts), Mod_Mom(DataPts)
 
         getMeshdia()
@@ -111,6 +110,8 @@ errorhandler:
 
         CS.def = 0
         CS.def1 = 0
+        CS.sigma_sag_sls = 0
+        CS.sigma_hog_sls = 0
         calcLoads(conStage, load)
 
         chkV(FAIL, va, vb, vc, vd, ve, vf, vg, fail_reason)

@@ -136,12 +136,17 @@ errorhandler:
         ufs.def = Math.Max(ufs.jj, ufs.kk)
 
         'SLS stresses in the deck under the wet construction loads, where calcDoubleEqual has not
-        'set them: sagging of a single deck span, hogging from the SLS support moment
-        Dim y_max, sigma_ratio As Single
+        'set them: sagging of a deck span, hogging from the SLS support moment
+        Dim y_max, sigma_ratio, w_sls, R As Single
         If CS.sigma_sag_sls = 0 And CS.sigma_hog_sls = 0 Then
             y_max = modUTIL.MAX(Deck.yp, Deck.h - Deck.yp)
+            w_sls = lLoad.dld + lLoad.dlcW + lLoad.reinft
             If (Deck.Prop + 1) * SpanType = 1 Then
-                CS.sigma_sag_sls = (lLoad.dld + lLoad.dlcW + lLoad.reinft) * Deck.Leff ^ 2 / 8 * 1000000.0 / (Deck.Ix / y_max)
+                CS.sigma_sag_sls = w_sls * Deck.Leff ^ 2 / 8 * 1000000.0 / (Deck.Ix / y_max)
+            ElseIf CS.ManSLS <> 0 Then
+                'end span with the SLS support moment: R = wL/2 - M/L, largest sagging moment R^2/2w
+                R = w_sls * Deck.Leff / 2 - Math.Abs(CS.ManSLS) / Deck.Leff
+                CS.sigma_sag_sls = R ^ 2 / (2 * w_sls) * 1000000.0 / (Deck.Ix / y_max)
             End If
             If CS.ManSLS <> 0 Then CS.sigma_hog_sls = Math.Abs(CS.ManSLS) * 1000000.0 / (Deck.Ixh / y_max)
             ufs.sls_sigma_hog = CS.sigma_hog_sls / Deck.py

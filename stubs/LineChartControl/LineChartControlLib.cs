@@ -10,7 +10,6 @@ namespace LineChartControl
     public class DataSeries
     {
         public PointCollection LineSeries { get; } = new PointCollection();
-        public Brush LineColor { get; set; } = Brushes.Blue;
     }
 
     public class DataCollection
@@ -43,7 +42,7 @@ namespace LineChartControl
             dc.DrawLine(new Pen(Brushes.Black, 1), Map(new Point(Xmin, 0)), Map(new Point(Xmax, 0)));
             foreach (DataSeries series in DataCollection.DataList)
             {
-                Pen pen = new Pen(series.LineColor, 1.5);
+                Pen pen = new Pen(Brushes.Blue, 1.5);
                 for (int i = 1; i < series.LineSeries.Count; i++)
                     dc.DrawLine(pen, Map(series.LineSeries[i - 1]), Map(series.LineSeries[i]));
             }

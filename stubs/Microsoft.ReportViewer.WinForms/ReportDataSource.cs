@@ -12,9 +12,9 @@ namespace Microsoft.Reporting.WinForms
             Value = dataSourceValue;
         }
 
-        public string Name { get; set; }
+        public string Name { get; private set; }
 
-        public object Value { get; set; }
+        public object Value { get; private set; }
     }
 
     public class ReportDataSourceCollection : Collection<ReportDataSource>

@@ -80,6 +80,8 @@ Public Class ConstructionStageTests
         Assert.Equal(R * R / 2 / w1, ec.cs_Map, 2)
         Assert.Equal(DeadLoad * 9 / 8, ec.cs_ManSLS, 2)
         Assert.Equal(0.005416 * DeadLoad * 81 / (210 * 1.5) * 1000, ec.cs_def, 1)
+        'SLS sagging stress in the deck: 9/128 gL^2 of the end span over Ix / 60
+        Assert.Equal(9 / 128 * DeadLoad * 9 * 1000000.0 / (1500000 / 60), ec.cs_sigma_sag_sls, 1)
     End Sub
 
     <Fact>

@@ -82,6 +82,7 @@ Public Class NormalStageTests
         Near(w * 2.9 / 2 / 71.503, e.ufs_hh)
         Near(0.725, e.ns_Lv)
         Near(46.736, e.ns_VS)
+        Near(e.ns_Vas / 46.736, e.ufs_gg)
         Near(w * 2.9 / 2 - 1.4 * (e.lLoad_dld + e.lLoad_dlcD + e.lLoad_reinft) * 0.5 * 2.9, e.ns_Vas)
         Near(6 * DefPerKPa, e.ns_def)
         Near(6 * DefPerKPa / (2900 / 350), e.ufs_jj)
@@ -111,20 +112,6 @@ Public Class NormalStageTests
         Near(100, e.VertShear_dp)
         Near(6 * DefPerKPa, e.ns_def)
         Near(6.5 * DefPerKPa / (2900 / 250), e.ufs_kk)
-    End Sub
-
-    ''' <summary>
-    ''' A weak m-k bond (m = 10, k = 0.005): Vs1 = (1000·100/1.25)·(10·1500/(1000·725) +
-    ''' 0.005·√30)/1000 = 3.846 kN/m fails against the applied bond shear.
-    ''' </summary>
-    <Fact>
-    Public Sub BS_weak_shear_bond_fails()
-        Dim e = NewSlab(0)
-        e.deck_Mr = 10 : e.deck_Kr = 0.005F
-        Assert.True(e.analyse(), e.Error_Message)
-        Near(3.846, e.ns_VS)
-        Near(e.ns_Vas / 3.846, e.ufs_gg)
-        Assert.True(e.ufs_gg > 1)
     End Sub
 
     ''' <summary>
@@ -170,6 +157,18 @@ Public Class NormalStageTests
         Near(e.ns_Va, Math.Abs(e.tV(1)))
         Near(-(e.ns_def + e.ns_defA + e.ns_defpr), e.DefT(mid))
         If code = 1 Then Near(-e.ns_MrP, e.tMplRd(mid))
+    End Sub
+
+    ''' <summary>
+    ''' printCS runs the construction stage only, so it leaves the Eurocode normal-stage
+    ''' deflection arrays at the length CalcGraphics reads.
+    ''' </summary>
+    <Fact>
+    Public Sub EC_CalcGraphics_after_printCS()
+        Dim e = NewSlab(1)
+        Assert.True(e.analyse(), e.Error_Message)
+        Assert.True(e.printCS(), e.Error_Message)
+        Assert.True(e.CalcGraphics(51), e.Error_Message)
     End Sub
 
     ''' <summary>

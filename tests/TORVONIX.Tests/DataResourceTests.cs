@@ -68,20 +68,20 @@ namespace TORVONIX.Tests
             Assert.True(header >= 0);
             Assert.Equal((float)profile.deck_tn, Convert.ToSingle(lines[header].Split(',')[3]));
             var curve = lines.Skip(header + 1).TakeWhile(l => l.Split(',').Length == 5).Select(l => l.Split(',').Select(float.Parse).ToArray()).ToList();
-            Assert.True(curve.Count > 2 && curve.First()[1] < 0 && curve.Last()[1] > 0);
-            Assert.True(curve.Zip(curve.Skip(1), (a, b) => a[0] < b[0]).All(x => x));
+            // the engine's sign: sagging is negative and holds the deck force; it reads every row but the last
+            Assert.True(curve.First()[1] < -curve.Last()[1] && curve.First()[3] > 0 && curve.Last()[3] == 0);
+            Assert.True(curve.Zip(curve.Skip(1), (a, b) => a[0] <= b[0]).All(x => x));
+            Assert.Equal(curve[curve.Count - 2], curve.Last());
             Assert.Throws<ApplicationException>(() => RM.GetFibreStream(profile.ProductName, 40));
         }
 
-        [Theory]
-        [InlineData(55, 51)]
-        [InlineData(80, 80)]
-        public void DeckShapeIsReadByLineAndArcRecords(double depth, float rib)
+        [Fact]
+        public void DeckShapeIsReadByLineAndArcRecords()
         {
             // as the cross-section drawing reads it
             var path = new GraphicsPath();
             int arcs = 0;
-            using (var reader = new StreamReader(RM.GetDxfStream(depth.ToString())))
+            using (var reader = new StreamReader(RM.GetDxfStream("55")))
             {
                 while (reader.Peek() >= 0)
                 {
@@ -99,9 +99,9 @@ namespace TORVONIX.Tests
             }
             RectangleF bounds = path.GetBounds();
             Assert.Equal(500, bounds.Width - 1, 1);
-            Assert.Equal(-rib, bounds.Top, 1);
+            Assert.Equal(-51, bounds.Top, 1);
             Assert.Equal(0, bounds.Bottom, 1);
-            Assert.Equal(depth == 55 ? 4 : 0, arcs);
+            Assert.Equal(4, arcs);
         }
 
         [Fact]

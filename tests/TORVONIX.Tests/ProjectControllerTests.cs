@@ -8,7 +8,6 @@ using TORVONIXDataModel;
 using TORVONIXDataResources;
 using TORVONIXShared.DataStructure;
 using Xunit;
-using ZenleRio;
 using ZenleRio.IO;
 using ZenleRio.UIControllers;
 using ZenleRio.Validation;
@@ -161,12 +160,28 @@ namespace TORVONIX.Tests
         }
 
         [Fact]
-        public void NewerFormatIsRefused()
+        public void FormatVersionPicksTheReader()
         {
-            string path = TempFile(".cmfx");
-            new XElement("TORVONIXProject", new XElement("VERSION", "9.1"), new XElement("BuildNo", "901"), new XElement("FormatVersion", "3.1")).Save(path);
+            // a "2.0" file stores no construction load: BS5950 derives max(1.5, 4.5 / 2.0 m)
             var pc = NewProject();
-            var e = Assert.Throws<LorvaraTORVONIXVersionException>(() => pc.OpenProject(path, false));
+            pc.EqualSpans = true;
+            pc.SpanLength1 = 2.0;
+            string path = TempFile(".cmfx");
+            pc.SaveProject(path);
+            XElement root = XElement.Load(path);
+            root.Element("FormatVersion").Value = "2.0";
+            root.Descendants("ConstLoad").Remove();
+            root.Save(path);
+            var opened = NewProject();
+            opened.OpenProject(path, false);
+            Assert.Equal(2.25, opened.ActiveModel.UDLLoadingData.ConstLoad);
+            // a copy keeps an edited construction load although the last load was "2.0"
+            opened.ActiveModel.UDLLoadingData.ConstLoad = 3;
+            opened.CopyActiveModel();
+            Assert.Equal(3, opened.Models[1].UDLLoadingData.ConstLoad);
+
+            new XElement("TORVONIXProject", new XElement("VERSION", "9.1"), new XElement("BuildNo", "901"), new XElement("FormatVersion", "3.1")).Save(path);
+            var e = Assert.Throws<LorvaraTORVONIXVersionException>(() => opened.OpenProject(path, false));
             File.Delete(path);
             Assert.Contains("9.1", e.Message);
             Assert.Contains("901", e.Message);
@@ -212,6 +227,7 @@ namespace TORVONIX.Tests
             Assert.Equal(LorvaraTORVONIXResourceDefaults.Instance.FindRange("Eurocode_Psf_Dead").Default.Value, model.DesignSettings.Psf_Dead);
             Assert.Equal(LorvaraTORVONIXResourceDefaults.Instance.FindStringDefault("Eurocode_NW_ConcreteGrade"), model.SlabData.ConcreteGrade.Label);
             Assert.Equal(LorvaraTORVONIXResourceDefaults.Instance.FindRange("Eurocode_MeshYield").Default.Value, model.ReinforcementData.MeshYield);
+            Assert.True(pc.ValidationResults[model].IsValid, string.Join("; ", Messages(pc).Select(m => m.Msg)));
             Assert.Contains("DesignCode", raised);
         }
 
@@ -253,6 +269,7 @@ namespace TORVONIX.Tests
 
             pc.AnalyseActiveModel();
             Assert.True(pc.IsAnalysed);
+            Assert.Contains(pc.Output.ConstructionStage.UnityFactors, uf => uf.IsApplicable && uf.Value > 0);
             Assert.Equal(pc.Output.Passed ? LorvaraTORVONIXAnalysisStatus.Passed : LorvaraTORVONIXAnalysisStatus.Failed, pc.AnalysisStatus);
             Assert.Contains("AnalysisStatus", raised);
 
@@ -266,16 +283,6 @@ namespace TORVONIX.Tests
             pc.AnalyseAllModels();
             Assert.True(pc.Models[0].IsAnalysed());
             Assert.False(pc.Models[1].IsAnalysed());
-        }
-
-        [Fact]
-        public void AnalysisOfDefaultModelFillsTheConstructionStage()
-        {
-            var model = LorvaraTORVONIXModelFactory.CreateModel("Calculation 1", LorvaraTORVONIXCurVersion.TORVONIX, LorvaraTORVONIXLocale.UK, LorvaraTORVONIXDesignCode.BS5950);
-            // the defaults leave the reinforcement to the user's choice
-            model.ReinforcementData.ReinforcementType = LorvaraTORVONIXReinforcementType.Mesh;
-            var output = new LorvaraCMFGDAController().Analyse(model);
-            Assert.Contains(output.ConstructionStage.UnityFactors, uf => uf.IsApplicable && uf.Value > 0);
         }
     }
 }

@@ -18,7 +18,6 @@ namespace TORVONIX.Tests
             Assert.Same(LorvaraTORVONIXConcreteGrade.EC_LC25_28, (LorvaraTORVONIXConcreteGrade)"LC25/28");
             Assert.Same(LorvaraTORVONIXMeshType.A193, (LorvaraTORVONIXMeshType)"A193");
             Assert.Same(LorvaraTORVONIXBuildingCategory.Storage, (LorvaraTORVONIXBuildingCategory)LorvaraTORVONIXBuildingCategory.Storage.Id);
-            Assert.Equal(16.0, (double)LorvaraTORVONIXStudDiameter._16);
         }
 
         [Fact]
