@@ -121,6 +121,28 @@ Public Class FireTests
     End Sub
 
     ''' <summary>
+    ''' BS fibre slab over two 3 m spans on the shipped table (MetFloor 60, 140 mm, 60 min, 30 kg).
+    ''' ABF turns the support past its hogging peak, so the hogging branch must fall after it; with
+    ''' the peak on the last row the search stalled and gave 2.99.
+    ''' </summary>
+    <Fact>
+    Public Sub BS_fibre_double_span_through_shipped_table()
+        Dim e = NewSlab(0, 60)
+        e.fire_Meth = 1
+        e.slab_reinfType = 0
+        e.mesh_type = "A142"
+        e.slab_h = 140
+        Dim file As String = IO.Path.Combine(IO.Path.GetDirectoryName(New Uri(GetType(FireTests).Assembly.CodeBase).LocalPath), "../../../../../003_TORVONIXDataResources/src/Data/MetFloor60 (30kg).txt")
+        For Each row In IO.File.ReadAllLines(file).SkipWhile(Function(l) l <> "MetFloor60,140,60,0.9,NW,30,350").Skip(1).TakeWhile(Function(l) l.Split(","c).Length = 5)
+            Dim v = row.Split(","c).Select(Function(x) Single.Parse(x, Globalization.CultureInfo.InvariantCulture)).ToArray()
+            e.addFireFibreData(v(0), v(1), v(2), v(3), v(4))
+        Next
+        Assert.True(e.analyse(), e.Error_Message)
+        Assert.True(e.Out_fibre)
+        Assert.InRange(e.ufs_mm, 0.1F, 1.0F)
+    End Sub
+
+    ''' <summary>
     ''' Beyond the profile's maximum period the fibre analysis is not used: the slab is checked by
     ''' the fire engineering method (FireShallow) on the temperature table, here 500 °C throughout,
     ''' so the bar keeps 0.67 and the concrete 0.60 of their strength.
