@@ -147,7 +147,8 @@ errorhandler:
     'without ponding exceeds the critical limit
     Private Sub ConstructionForcesBS(ByVal nospans As Integer)
         Dim load As Single
-        Dim iterative As Boolean = (nospans = 2 And AnOptions.IEMflag And Not (SpanType = spanType_index.stDOUBLEorCONTINUOUS And Math.Abs(SPAN1 - SPAN2) > 0.01))
+        Dim unequal As Boolean = (SpanType = spanType_index.stDOUBLEorCONTINUOUS And Math.Abs(SPAN1 - SPAN2) > 0.01)
+        Dim iterative As Boolean = (nospans = 2 And AnOptions.IEMflag And Not unequal)
 
         double_equal.noruns = 1
         calcCSForces()
@@ -160,7 +161,7 @@ errorhandler:
             calcLoads(conStage, load)
             calcCSForces()
         End If
-        If SpanType = spanType_index.stDOUBLEorCONTINUOUS And Math.Abs(SPAN1 - SPAN2) > 0.01 Then
+        If unequal Then
             'unequal bays: no redistribution
             CS.ManW = CS.Man
             CS.VaW = CS.Va
@@ -222,15 +223,10 @@ errorhandler:
 
         'concrete load as designed for: with ponding when it was applied
         If isPondingApplied Then
-            lLoad.dlcp = ponding
-            lLoad.dlc_SuperPonding = conc_incl_ponding
+            SetConcreteLoads(conc_incl_ponding, ponding)
         Else
-            lLoad.dlcp = 0
-            lLoad.dlc_SuperPonding = lLoad.dlc_no_ponding_unfact
+            SetConcreteLoads(lLoad.dlc_no_ponding_unfact, 0)
         End If
-        lLoad.dlcW = lLoad.dlc_SuperPonding
-        lLoad.dlc = lLoad.dlc_SuperPonding
-        lLoad.dlcD = lLoad.dlc_SuperPonding * Slab.rhoD / Slab.rhoW
         CS.udlT = Europsf.gamg * (lLoad.dld + lLoad.reinft + lLoad.dlc) + Europsf.gamq * 2 * lLoad.ilc
     End Sub
 
@@ -321,16 +317,21 @@ errorhandler:
 
         If stage = conStage Then
             calcLoads_ponding(Slab.rhoW, CS.def, lLoad.dlc_no_ponding_unfact, wet, ponding)
-            lLoad.dlcp = ponding
-            lLoad.dlc_SuperPonding = wet
-            lLoad.dlcW = wet
-            lLoad.dlc = wet
-            lLoad.dlcD = wet * Slab.rhoD / Slab.rhoW
+            SetConcreteLoads(wet, ponding)
             load = lLoad.dld + lLoad.dlc + lLoad.ilc + lLoad.reinft
         Else
             lLoad.dlc = lLoad.dlcD
             load = lLoad.dld + lLoad.dlc + lLoad.reinft + lLoad.ssd + lLoad.scs + lLoad.sfi + lLoad.ilo + lLoad.ilp
         End If
+    End Sub
+
+    ''' <summary> The wet concrete load of the construction stage with its ponding part; the dry load follows by density </summary>
+    Private Sub SetConcreteLoads(ByVal wet As Double, ByVal ponding As Double)
+        lLoad.dlcp = ponding
+        lLoad.dlc_SuperPonding = wet
+        lLoad.dlcW = wet
+        lLoad.dlc = wet
+        lLoad.dlcD = wet * Slab.rhoD / Slab.rhoW
     End Sub
 
     ''' <summary>

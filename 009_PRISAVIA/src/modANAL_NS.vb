@@ -352,8 +352,7 @@ errorhandler:
         Dim np As Single = nPoints
         Dim Leff As Single = Slab.Leff
         Dim f_dld, f_dlc, f_ilo, f_ilp, f_scs, f_sfi, f_ssd, f_reinf, w_udl As Single
-        Dim Ma, Mb, Ra_t, Rb_t, x_start, x_end, beb, ber, load_w, load_width, fac, span_type As Single
-        Dim tM(), tV() As Single
+        Dim x_start, x_end, beb, ber, load_w, load_width, fac, span_type As Single
         Dim xa(np) As Single
         Dim i As Integer
         Dim Av_mem As Single = NS.Av
@@ -365,9 +364,7 @@ errorhandler:
 
         GetFactoredLoad_UDL(lc, f_dld, f_dlc, f_ilo, f_scs, f_sfi, f_ilp, f_ssd, f_reinf)
         w_udl = f_dld + f_dlc + f_reinf + f_ilo + f_ilp + f_scs + f_sfi + f_ssd
-        beb = 1000 : ber = 1000 : x_start = 0
-        calcMV_Trap(Ma, Mb, Ra_t, Rb_t, x_start, Leff, w_udl, w_udl, xa, tM, tV, np, beb, ber, Leff)
-        NS_AddForces(M, V, tM, tV, 1)
+        NS_AddPatch(M, V, xa, 0, Leff, w_udl, 1000, 1000)
 
         If NUMALL > 0 Or NUMALR > 0 Then
             Dim fALL(NUMALL), fALR(NUMALR) As Single
@@ -407,17 +404,17 @@ errorhandler:
         Dim np As Single = nPoints
         Dim Leff As Single = Slab.Leff
         calcMV_Trap(Ma, Mb, Ra_t, Rb_t, x_start, Leff, w, w, xa, tM, tV, np, beb, ber, Leff)
-        NS_AddForces(M, V, tM, tV, 1)
+        NS_AddForces(M, V, tM, tV)
         If x_end < Leff Then
             calcMV_Trap(Ma, Mb, Ra_t, Rb_t, x_end, Leff, -w, -w, xa, tM, tV, np, beb, ber, Leff)
-            NS_AddForces(M, V, tM, tV, 1)
+            NS_AddForces(M, V, tM, tV)
         End If
     End Sub
 
-    Private Sub NS_AddForces(ByRef M() As Single, ByRef V() As Single, ByVal tM() As Single, ByVal tV() As Single, ByVal f As Single)
+    Private Sub NS_AddForces(ByRef M() As Single, ByRef V() As Single, ByVal tM() As Single, ByVal tV() As Single)
         For i As Integer = 1 To nPoints
-            M(i) = M(i) + f * tM(i)
-            V(i) = V(i) + f * tV(i)
+            M(i) = M(i) + tM(i)
+            V(i) = V(i) + tV(i)
         Next
     End Sub
 
