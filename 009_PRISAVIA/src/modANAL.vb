@@ -46,7 +46,8 @@ Partial Module modANAL
             If FAIL Then Exit Sub
 
             If UserselectedCalulateMinMesh Or UserselectedCalulateMinBar Then
-                MinimumMesh(FAIL, ErrMsg)
+                Dim meshFail As Boolean
+                MinimumMesh(meshFail, ErrMsg)
             End If
         End If
         Exit Sub

@@ -1794,14 +1794,8 @@ ByVal version As curVersion_index
                     be_b = bm / 1000 + 4 / 3 * (1 - dist(pt) / L) * dist(pt)
                 End If
                 be_r = bm / 1000 + (1 - dist(pt) / L) * dist(pt)
-                ' The first and last intervals carry half weight.
-                If pt = 1 Or pt = npts - 1 Then
-                    sum_beb = sum_beb + be_b * dx / 2
-                    sum_ber = sum_ber + be_r * dx / 2
-                Else
-                    sum_beb = sum_beb + be_b * dx
-                    sum_ber = sum_ber + be_r * dx
-                End If
+                sum_beb = sum_beb + be_b * dx
+                sum_ber = sum_ber + be_r * dx
             End If
         Next
         beb = sum_beb / (xe - xs)

@@ -52,7 +52,6 @@ Public Class FireTests
     ''' </summary>
     <Theory>
     <InlineData(60.0F, 5.97214, 3.83129, 7.7697)>
-    <InlineData(120.0F, 3.98527, 1.29921, 4.612)>
     Public Sub EC_mesh_deck_slab(ByVal prd As Single, ByVal msag As Double, ByVal mhog As Double, ByVal mr As Double)
         Dim e = NewSlab(1, prd)
         e.mesh_cover = 30
@@ -148,6 +147,19 @@ Public Class FireTests
         Near(5.59723, e.fire_Msag)
         Near(8.67475, e.fire_Mr)
         Near(e.fire_Ma / e.fire_Mr, e.ufs_mm)
+    End Sub
+
+    ''' <summary>
+    ''' Mesh to be calculated with a fire check that no mesh passes: the search does not turn the
+    ''' failed check into a calculation error, and the fire unity factor is a result above 1.
+    ''' </summary>
+    <Fact>
+    Public Sub EC_minimum_mesh_search_with_failing_fire_check()
+        Dim e = NewSlab(1, 120)
+        e.mesh_type = ""
+        e.lLoad_ilo = 10
+        Assert.True(e.analyse(), e.Error_Message)
+        Assert.True(e.ufs_mm > 1, "fire unity factor " & e.ufs_mm)
     End Sub
 
     Private Shared Sub AddFibreTable(ByVal e As PRISAVIA.PRISAVIA_DLL.PRISAVIA)

@@ -104,6 +104,22 @@ Public Class NormalStageTests
     End Sub
 
     ''' <summary>
+    ''' BS 5950-4: a 20 kN imposed load on 100 x 10 mm at midspan spreads over bm = 100 + 2·70 =
+    ''' 240 mm and, averaged over its length, be = bm + 2·(1 - x/L)·x = 1.69 m; it adds
+    ''' 1.6·20·(2.9/4 - 0.01/8) / 1.69 = 13.704 kNm/m to the midspan moment.
+    ''' </summary>
+    <Fact>
+    Public Sub BS_point_load_moment_over_the_averaged_width()
+        Dim udl = NewSlab(0)
+        Assert.True(udl.analyse(), udl.Error_Message)
+        Dim m As Double = udl.ns_Map
+        Dim e = NewSlab(0)
+        Assert.True(e.addPointLoad(0, 20, 100, 0, 1450, 10))
+        Assert.True(e.analyse(), e.Error_Message)
+        Near(m + 13.704, e.ns_Map)
+    End Sub
+
+    ''' <summary>
     ''' The diagrams follow the analysis: midspan moment, end shear and midspan deflection under
     ''' BS (51 points, and 21 points through interpolation with a point load) and the Eurocodes,
     ''' also after the stages have been printed again (printCS clears the results, printNS redoes them).
