@@ -101,6 +101,20 @@ namespace TORVONIX.Tests
         }
 
         [Fact]
+        public void AddLoadsWithZeroSpanPaintsAndGivesAnImage()
+        {
+            var model = Model();
+            model.SpanData.SpanLength1 = 0;
+            model.AdditionalParallelLoads.Add(new LorvaraTORVONIXParallelLoad { Number = 1, Color = "#FF0000", Name = "a", StartDistance = 1000, EndDistance = 3000, Width = 600 });
+            model.AdditionalPointLoads.Add(new LorvaraTORVONIXPointLoad { Number = 1, Color = "#00FF00", Name = "c", Location = 5000, Length = 500, Width = 300 });
+            var graph = new LorvaraTORVONIXAddLoadsGraph { Width = 350, Height = 250 };
+
+            graph.UpdateView(model);
+            graph.DrawToBitmap(new Bitmap(350, 250), new Rectangle(0, 0, 350, 250));
+            Assert.NotNull(graph.ToImage());
+        }
+
+        [Fact]
         public void GeneralArrangementDrawsThePropsTheModelHasAndFocusesTheSupportWidth()
         {
             var model = Model();

@@ -85,7 +85,8 @@ namespace GLib.GDrawing.GElement
     internal sealed class Extent
     {
         public double MinX = double.MaxValue, MinY = double.MaxValue, MaxX = double.MinValue, MaxY = double.MinValue;
-        public bool IsEmpty { get { return MinX > MaxX; } }
+        /// <summary>No point, or a non-finite one: nothing to fit or to render.</summary>
+        public bool IsEmpty { get { return !(MinX <= MaxX && MinY <= MaxY) || double.IsInfinity(Width + Height); } }
         public double Width { get { return MaxX - MinX; } }
         public double Height { get { return MaxY - MinY; } }
 
