@@ -627,6 +627,14 @@ namespace TORVONIXReportGenerator
     /// </summary>
     public class LorvaraTORVONIXReportingOptions
     {
+        /// <summary>The full report: two decimals and every part printed.</summary>
+        public LorvaraTORVONIXReportingOptions()
+        {
+            Precision = 2;
+            PrintingFullOutput = PrintingConsStage = PrintingNormalStage = PrintingGraphs = PrintingTabular = true;
+            PrintingAddLoadDia = PrintingSlabDrawing = PrintingGADrawing = PrintingProfileDetails = true;
+        }
+
         public Int32 Precision { get; set; }
         public Boolean PrintingFullOutput { get; set; }
         public Boolean PrintingConsStage { get; set; }

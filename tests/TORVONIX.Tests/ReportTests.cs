@@ -15,16 +15,6 @@ namespace TORVONIX.Tests
     {
         private static readonly XNamespace Rdl = "http://schemas.microsoft.com/sqlserver/reporting/2010/01/reportdefinition";
 
-        private static LorvaraTORVONIXReportingOptions Options(bool fullOutput)
-        {
-            return new LorvaraTORVONIXReportingOptions
-            {
-                Precision = 2, PrintingFullOutput = fullOutput, PrintingConsStage = true, PrintingNormalStage = true,
-                PrintingGraphs = true, PrintingTabular = true, PrintingAddLoadDia = true, PrintingSlabDrawing = true,
-                PrintingGADrawing = true, PrintingProfileDetails = true
-            };
-        }
-
         /// <summary> An analysed BS 5950 calculation, an unanalysed one, and an analysed Eurocode one. </summary>
         private static LorvaraTORVONIXReportGenerator Generator(LocalReport localReport)
         {
@@ -47,24 +37,28 @@ namespace TORVONIX.Tests
             };
         }
 
+        /// <summary> The report with the options' defaults, as the Full Report tab builds it. </summary>
         [Fact]
         public void ReportHasOneSectionPerAnalysedCalculationWithTablesBoundToTheirData()
         {
-            LorvaraReportHelper.Options = Options(true);
+            LorvaraReportHelper.Options = new LorvaraTORVONIXReportingOptions();
             LocalReport localReport = new LocalReport();
             LorvaraTORVONIXReportGenerator gen = Generator(localReport);
-            gen.Run();
+            MemoryStream stream;
+            ReportDataSource[] sources;
+            gen.GenerateReport(out stream, out sources);
 
-            XDocument doc = XDocument.Parse(localReport.ReportDefinition);
+            XDocument doc = XDocument.Load(stream);
             Assert.Equal(2, doc.Descendants(Rdl + "ReportSection").Count());
             string[] dataSets = doc.Descendants(Rdl + "DataSet").Select(d => (string)d.Attribute("Name")).ToArray();
-            Assert.Equal(dataSets, localReport.DataSources.Select(s => s.Name).ToArray());
+            Assert.Equal(dataSets, sources.Select(s => s.Name).ToArray());
             Assert.All(doc.Descendants(Rdl + "DataSetName"), n => Assert.Contains(n.Value, dataSets));
             // the calculation details table of each section states its design standard
-            string[] cells = localReport.DataSources.SelectMany(s => ((DataTable)s.Value).Rows.Cast<DataRow>())
+            string[] cells = sources.SelectMany(s => ((DataTable)s.Value).Rows.Cast<DataRow>())
                 .SelectMany(r => r.ItemArray).OfType<string>().ToArray();
             Assert.Contains(LorvaraTORVONIXDesignCode.BS5950.Label, cells);
             Assert.Contains(LorvaraTORVONIXDesignCode.Eurocode.Label, cells);
+            Assert.Contains("2.40 kN/m²", cells);   // wet concrete weight, two decimals
         }
 
         [Fact]
@@ -74,7 +68,7 @@ namespace TORVONIX.Tests
             MemoryStream stream;
             ReportDataSource[] sources;
 
-            LorvaraReportHelper.Options = Options(true);
+            LorvaraReportHelper.Options = new LorvaraTORVONIXReportingOptions();
             gen.GenerateReport(out stream, out sources);
             XDocument doc = XDocument.Load(stream);
             string[] embedded = doc.Descendants(Rdl + "EmbeddedImage").Select(i => (string)i.Attribute("Name")).ToArray();
@@ -85,7 +79,7 @@ namespace TORVONIX.Tests
             Assert.Contains(doc.Descendants(Rdl + "Image"), i => i.Element(Rdl + "Value").Value == "GAImg" + guid);
 
             // without full output only the two logos are embedded
-            LorvaraReportHelper.Options = Options(false);
+            LorvaraReportHelper.Options = new LorvaraTORVONIXReportingOptions { PrintingFullOutput = false };
             gen.GenerateReport(out stream, out sources);
             doc = XDocument.Load(stream);
             Assert.Equal(new[] { LorvaraReportHelper.TORVONIX_Logo3, LorvaraReportHelper.LORVARA_ReportLogo },

@@ -5,12 +5,14 @@ using Microsoft.Reporting.WinForms;
 using TORVONIXDataModel;
 using TORVONIXReportGenerator;
 using ZenleRio.UIControllers;
+using ZenleRio.Validation;
 
 namespace TORVONIXReport
 {
     /// <summary>
     /// Shows the report of the project file named by the first command-line argument, with every
-    /// calculation analysed and every report option on. With no argument the viewer stays empty.
+    /// valid calculation analysed. With no argument, or a file that can't be opened, the viewer
+    /// stays empty.
     /// </summary>
     public class frmMain : Form
     {
@@ -33,31 +35,32 @@ namespace TORVONIXReport
             string fileName = args[1];
 
             LorvaraTORVONIXProjectController controller = new LorvaraTORVONIXProjectController(null, null);
-            controller.OpenProject(fileName, false);
-            // Each valid calculation is analysed in turn as the active one, as the main window does;
-            // AnalyseAllModels would also skip calculations whose input pages were not all visited.
+            try
+            {
+                controller.OpenProject(fileName, false);
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(ex.Message, "Open project", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+                return;
+            }
+            // Each calculation is analysed in turn as the active one, as the main window does, with
+            // every input checked as if each page had been opened; one with errors is left out.
+            string leftOut = "";
             foreach (LorvaraTORVONIXModelData model in controller.Models.ToList())
             {
                 controller.ActiveModel = model;
+                model.EnvironmentSettings.Slab_IsVisited = true;
                 bool isValid, isFinished, hasWarnings;
                 controller.CanAnalyseActiveModel(out isValid, out isFinished, out hasWarnings);
                 if (isValid)
                     controller.AnalyseActiveModel();
+                else
+                    leftOut += model.Name + ": " + string.Join(" ", controller.ValidationResults[model].GetMsgs()
+                        .Where(m => m.MsgType == LorvaraTORVONIXValidationMessageType.Error).Select(m => m.Msg)) + Environment.NewLine;
             }
-
-            LorvaraReportHelper.Options = new LorvaraTORVONIXReportingOptions
-            {
-                Precision = 2,
-                PrintingFullOutput = true,
-                PrintingConsStage = true,
-                PrintingNormalStage = true,
-                PrintingGraphs = true,
-                PrintingTabular = true,
-                PrintingAddLoadDia = true,
-                PrintingSlabDrawing = true,
-                PrintingGADrawing = true,
-                PrintingProfileDetails = true
-            };
+            if (leftOut != "")
+                MessageBox.Show("Not analysed and left out of the report:" + Environment.NewLine + leftOut, "Report", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
 
             LorvaraTORVONIXReportGenerator gen = new LorvaraTORVONIXReportGenerator(reportViewer.LocalReport);
             gen.Project = controller.Project;
