@@ -102,6 +102,37 @@ namespace TORVONIX.Tests
             Assert.False(pc.ValidationResults.ContainsKey(original));
         }
 
+        [Fact]
+        public void RemovingTheActiveCalculationWhileTheListClearsItsSelection()
+        {
+            var pc = NewProject();
+            pc.CopyActiveModel();
+            var active = pc.ActiveModel;
+            // the list's SelectedItem, bound two-way to ActiveModel, loses its item and writes null
+            pc.Models.CollectionChanged += (s, e) => { if (e.OldItems != null) pc.ActiveModel = null; };
+            pc.RemoveModel(active);
+            Assert.Same(Assert.Single(pc.Models), pc.ActiveModel);
+            pc.CopyActiveModel();
+        }
+
+        [Fact]
+        public void NewCalculationGivenItsInputsThroughTheWindowBindingsAnalyses()
+        {
+            var pc = NewProject();
+            pc.DesignCode = LorvaraTORVONIXDesignCode.Eurocode;
+            // as the window adds a calculation and the user opens each section and fills it in
+            pc.AddNewModel("Calculation 2");
+            pc.ActiveModel = pc.Models[1];
+            pc.Details_IsExpanded = pc.GA_IsExpanded = pc.Loading_IsExpanded = pc.Profile_IsExpanded = pc.Slab_IsExpanded = true;
+            pc.ReinforcementType = LorvaraTORVONIXResourceManager.Instance.GetApplicableReinforcementTypes(pc.DesignCode, pc.ActiveModel.ProfileData.Grade).Single(t => t == LorvaraTORVONIXReinforcementType.Fibre);
+            pc.ActiveModel.ReinforcementData.FibreType = LorvaraTORVONIXResourceManager.LoadFibreTypeData()[0];
+            pc.Analysis_IsExpanded = true;
+            bool isValid, isFinished, hasWarnings;
+            Assert.True(pc.CanAnalyseActiveModel(out isValid, out isFinished, out hasWarnings), string.Join("; ", Messages(pc).Select(m => m.Msg)));
+            pc.AnalyseActiveModel();
+            Assert.True(pc.IsAnalysed);
+        }
+
         static void WriteOldFormatFile(string path, Dictionary<string, string> values)
         {
             Func<int, string, string[], string[]> slots = (n, suffix, fields) =>

@@ -215,10 +215,12 @@ namespace ZenleRio.UIControllers
 
         public void RemoveModel(LorvaraTORVONIXModelData model)
         {
+            // A list bound to ActiveModel may clear it while the model is removed.
+            bool wasActive = model == m_ActiveModel;
             int index = m_Project.Models.IndexOf(model);
             m_Project.Models.Remove(model);
             m_ValidationResults.Remove(model);
-            if (model == m_ActiveModel)
+            if (wasActive)
                 ActiveModel = m_Project.Models.Count == 0 ? null : m_Project.Models[Math.Min(index, m_Project.Models.Count - 1)];
             OnPropertyChanged(nameof(ValidationResults));
         }
