@@ -14,7 +14,7 @@ namespace TORVONIXDataModel
         public string Name
         {
             get { return name; }
-            set { name = value; OnPropertyChanged("Name"); }
+            set { name = value; OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXModelData>(s => s.Name)); }
         }
         public string GUID { get; set; }
         public string Index { get; set; }
@@ -51,7 +51,7 @@ namespace TORVONIXDataModel
         public bool Report
         {
             get { return EnvironmentSettings.Report; }
-            set { EnvironmentSettings.Report = value; OnPropertyChanged("Report"); }
+            set { EnvironmentSettings.Report = value; OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXModelData>(s => s.Report)); }
         }
 
         public LorvaraTORVONIXModelData()

@@ -32,7 +32,7 @@ namespace TORVONIXDataModel
         }
 
         /// <summary>
-        /// Counts only SUCCESS models; other statuses fall into neither this count nor
+        /// Counts only Passed models; other statuses fall into neither this count nor
         /// FailedModels.
         /// </summary>
         public int PassedModels

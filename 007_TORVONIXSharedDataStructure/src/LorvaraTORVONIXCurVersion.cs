@@ -19,11 +19,6 @@ namespace TORVONIXShared.DataStructure
             throw new NotSupportedException();
         }
 
-        public static implicit operator LorvaraTORVONIXCurVersion(int value)
-        {
-            return Convert(value);
-        }
-
         public override string ToString()
         {
             return Label;

@@ -23,11 +23,6 @@ namespace TORVONIXShared.DataStructure
             throw new NotSupportedException();
         }
 
-        public static implicit operator LorvaraTORVONIXDesignCode(int value)
-        {
-            return Convert(value);
-        }
-
         public override string ToString()
         {
             return Label;

@@ -1,7 +1,4 @@
-Option Strict Off
-
 Imports MB.Tools
-Imports PRISAVIA.PRISAVIA_DLL
 
 ''' <summary>
 ''' Construction stage through the engine class, filled as LorvaraCMFGDAController fills it.

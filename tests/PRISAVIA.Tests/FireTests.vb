@@ -1,5 +1,3 @@
-Imports PRISAVIA.PRISAVIA_DLL
-
 ''' <summary>
 ''' Fire resistance through the engine's public API (analyse). The expected resistances are worked
 ''' by hand from the formulas of modFIRE for a 130 mm slab on a 60 mm trapezoidal deck (pitch 300,
@@ -86,8 +84,7 @@ Public Class FireTests
 
     ''' <summary>
     ''' BS fibre slab over two 3 m spans on the shipped table (MetFloor 60, 140 mm, 60 min, 30 kg).
-    ''' ABF turns the support past its hogging peak, so the hogging branch must fall after it; with
-    ''' the peak on the last row the search stalled and gave 2.99.
+    ''' ABF turns the support past its hogging peak, where the table's hogging branch falls.
     ''' </summary>
     <Fact>
     Public Sub BS_fibre_double_span_through_shipped_table()

@@ -1,5 +1,3 @@
-Imports PRISAVIA.PRISAVIA_DLL
-
 ''' <summary>
 ''' Normal (composite) stage through the engine's public API (analyse, CalcGraphics). The slab is
 ''' 130 mm on a 60 mm trapezoidal deck (pitch 300, trough 120, crest 100, Ap 1500 mm²/m, yp 30,

@@ -1,5 +1,3 @@
-Imports PRISAVIA.PRISAVIA_DLL
-
 ''' <summary>
 ''' The engine as the normal-stage and fire tests fill it: a 130 mm slab on a 60 mm trapezoidal
 ''' deck (pitch 300, trough 120, crest 100, Ap 1500 mm²/m, yp 30, py 350), two 3 m spans on

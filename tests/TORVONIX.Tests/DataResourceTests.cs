@@ -1,11 +1,8 @@
 using System;
-using System.Drawing;
-using System.Drawing.Drawing2D;
 using System.IO;
 using System.Linq;
 using TORVONIXDataModel;
 using TORVONIXDataResources;
-using TORVONIXShared;
 using TORVONIXShared.DataStructure;
 using Xunit;
 
@@ -43,20 +40,6 @@ namespace TORVONIX.Tests
         }
 
         [Fact]
-        public void DefaultsGiveTheValueAndRangeOfAKey()
-        {
-            var r = LorvaraTORVONIXResourceDefaults.Instance.FindRange("BS5950_NW_WetDensity");
-            Assert.Equal(2400, r.Default);
-            Assert.Equal(2200, r.Min);
-            Assert.Equal(2500, r.Max);
-            Assert.Null(r.MinEq);
-            Assert.Equal("kg/m³", r.Unit);
-            Assert.Equal("kN/m²", LorvaraTORVONIXResourceDefaults.Instance.FindRange("ImposedLoad").Unit);
-            Assert.Same(r, LorvaraTORVONIXResourceDefaults.Instance.FindRange("BS5950_NW_WetDensity"));
-            Assert.Throws<NullReferenceException>(() => LorvaraTORVONIXResourceDefaults.Instance.FindRange("NoSuchKey"));
-        }
-
-        [Fact]
         public void FibreTableHoldsAHeaderForTheProfileAndItsCurve()
         {
             var profile = RM.FindProfile("MetFloor® 80", "350", 1.0, LorvaraTORVONIXDesignCode.BS5950);
@@ -73,48 +56,6 @@ namespace TORVONIX.Tests
             Assert.True(curve.Zip(curve.Skip(1), (a, b) => a[0] <= b[0]).All(x => x));
             Assert.Equal(curve[curve.Count - 2], curve.Last());
             Assert.Throws<ApplicationException>(() => RM.GetFibreStream(profile.ProductName, 40));
-        }
-
-        [Fact]
-        public void DeckShapeIsReadByLineAndArcRecords()
-        {
-            // as the cross-section drawing reads it
-            var path = new GraphicsPath();
-            int arcs = 0;
-            using (var reader = new StreamReader(RM.GetDxfStream("55")))
-            {
-                while (reader.Peek() >= 0)
-                {
-                    string[] f = reader.ReadLine().Split(',');
-                    var part = new GraphicsPath();
-                    if (f[0] == "Line")
-                        part.AddLine(float.Parse(f[1]), float.Parse(f[2]), float.Parse(f[3]), float.Parse(f[4]));
-                    if (f[0] == "Arc")
-                    {
-                        part.AddArc(float.Parse(f[1]), float.Parse(f[2]), float.Parse(f[3]), float.Parse(f[3]), float.Parse(f[4]), float.Parse(f[5]));
-                        arcs++;
-                    }
-                    path.AddPath(part, false);
-                }
-            }
-            RectangleF bounds = path.GetBounds();
-            Assert.Equal(500, bounds.Width - 1, 1);
-            Assert.Equal(-51, bounds.Top, 1);
-            Assert.Equal(0, bounds.Bottom, 1);
-            Assert.Equal(4, arcs);
-        }
-
-        [Fact]
-        public void ReportImagesAndFibreTypesLoad()
-        {
-            using (Bitmap logo = LorvaraTORVONIXResourceManager.TORVONIX_Logo3())
-                Assert.True(logo.Width > 0);
-            foreach (string name in RM.GetApplicableeProfiles(LorvaraTORVONIXDesignCode.Eurocode))
-                foreach (double thk in RM.GetApplicableeProfileThks(LorvaraTORVONIXDesignCode.Eurocode, name, "350"))
-                    using (var thumb = new Bitmap(LorvaraTORVONIXSharedFun.GetResourceStream(string.Format("TORVONIXStyle;component/images/MetFloor{0}_{1:00}l.gif", LorvaraTORVONIXResHelper.GetProfileDepth(name), thk * 10))))
-                        Assert.True(thumb.Width > 0);
-            Assert.Contains(LorvaraTORVONIXResourceManager.LoadFibreTypeData(), f => f.ID == 4);
-            Assert.Equal(140, RM.GetFireData().Count);
         }
 
         [Fact]

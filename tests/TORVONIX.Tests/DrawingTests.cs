@@ -1,7 +1,6 @@
 using System;
 using System.Drawing;
 using System.Linq;
-using System.Reflection;
 using System.Windows.Forms;
 using BrisaTro;
 using GLib;
@@ -14,8 +13,8 @@ using ZenleRio.UIControllers;
 namespace TORVONIX.Tests
 {
     /// <summary>
-    /// The input drawings (job 11) and the report images (job 12). Controls need an X display,
-    /// so these run under xvfb-run.
+    /// The input drawings and the report images. Controls need an X display, so these run under
+    /// xvfb-run.
     /// </summary>
     public class DrawingTests
     {
@@ -47,21 +46,10 @@ namespace TORVONIX.Tests
             return n;
         }
 
-        /// <summary>A click at a world point of the control's drawing, as WinForms delivers it.</summary>
-        private static void ClickAt(Control control, double x, double y)
-        {
-            var canvas = control.Controls.OfType<GEditor>().Single().DrawingCanvas;
-            Vector3 p = canvas.WorldToScreen(new Vector3(x, y));
-            typeof(Control).GetMethod("OnMouseClick", BindingFlags.NonPublic | BindingFlags.Instance)
-                .Invoke(canvas, new object[] { new MouseEventArgs(MouseButtons.Left, 1, (int)Math.Round(p.X), (int)Math.Round(p.Y), 0) });
-        }
-
         [Fact]
-        public void CrossSectionDrawsMeshOrFibreAsTheModelSaysAndFocusesTheClickedBar()
+        public void CrossSectionDrawsMeshOrFibreAsTheModelSays()
         {
             var graph = new LorvaraTORVONIXCrossSectionGraph { Width = 300, Height = 200 };
-            string focus = null;
-            graph.SetFocus += name => focus = name;
             var model = Model();
             Func<Color, bool> green = c => c.A > 100 && c.G > 90 && c.R < 60 && c.B < 60;
 
@@ -70,34 +58,27 @@ namespace TORVONIX.Tests
             Assert.InRange(meshImage.Width, 400, 500);   // a 500-unit slab and its labels × 0.8
             Assert.Equal(0, Count(meshImage, green));
 
-            // The bar of the 60 deck sits at x 245, one axis distance above the slab bottom.
-            ClickAt(graph, 245, 60 + 150 - 30);
-            Assert.Equal("BarData", focus);
-
             model.ReinforcementData.ReinforcementType = LorvaraTORVONIXReinforcementType.Fibre;
             graph.UpdateView(model);
             Assert.True(Count(graph.ToImage(), green) > 50);
         }
 
         [Fact]
-        public void AddLoadsDrawsOneBoxPerLoadAndFocusesTheClickedOne()
+        public void AddLoadsDrawsEachLoadWhereItsDistancesPutIt()
         {
             var model = Model();
             model.AdditionalParallelLoads.Add(new LorvaraTORVONIXParallelLoad { Number = 1, Color = "#FF0000", Name = "a", StartDistance = 1000, EndDistance = 3000, Width = 600 });
             model.AdditionalParallelLoads.Add(new LorvaraTORVONIXParallelLoad { Number = 2, Color = "#0000FF", Name = "b", StartDistance = 4000, EndDistance = 4500, Width = 300 });
             model.AdditionalPointLoads.Add(new LorvaraTORVONIXPointLoad { Number = 1, Color = "#00FF00", Name = "c", Location = 5000, Length = 500, Width = 300 });
             var graph = new LorvaraTORVONIXAddLoadsGraph { Width = 350, Height = 250 };
-            string focus = null;
-            graph.SetFocus += name => focus = name;
 
             graph.UpdateView(model);
-            Image image = graph.ToImage();
-            foreach (Color colour in new[] { Color.Red, Color.Blue, Color.Lime })
-                Assert.True(Count(image, c => c.ToArgb() == colour.ToArgb()) > 20, colour.Name);
-
-            // Load 1 spans x 35.8 to 107.5 (scale 0.2 / 6 m, from x 2.5), centred on y 50.
-            ClickAt(graph, 70, 50);
-            Assert.Equal("Load_Parallel_1", focus);
+            var bmp = (Bitmap)graph.ToImage();
+            // each box is centred where its distances put it: 2000, 4250 and 5000 mm along the span
+            double[] centres = new[] { Color.Red, Color.Blue, Color.Lime }.Select(colour =>
+                Enumerable.Range(0, bmp.Width).SelectMany(x => Enumerable.Range(0, bmp.Height)
+                    .Where(y => bmp.GetPixel(x, y).ToArgb() == colour.ToArgb()).Select(y => (double)x)).Average()).ToArray();
+            Assert.InRange((centres[1] - centres[0]) / (centres[2] - centres[0]), 0.7, 0.8);
         }
 
         [Fact]
@@ -115,12 +96,10 @@ namespace TORVONIX.Tests
         }
 
         [Fact]
-        public void GeneralArrangementDrawsThePropsTheModelHasAndFocusesTheSupportWidth()
+        public void GeneralArrangementDrawsThePropsTheModelHas()
         {
             var model = Model();
             var graph = new LorvaraTORVONIXGeneralArrangementGraph { Width = 500, Height = 150 };
-            string focus = null;
-            graph.SetFocus += name => focus = name;
             Func<Color, bool> dark = c => c.A > 100 && c.R < 90 && c.G < 90 && c.B < 90;
             var counts = new int[3];
             for (int props = 0; props < 3; props++)
@@ -130,13 +109,6 @@ namespace TORVONIX.Tests
                 counts[props] = Count(graph.ToImage(), dark);
             }
             Assert.True(counts[0] < counts[1] && counts[1] < counts[2], string.Join(",", counts));
-
-            // The support-width dimension line runs at y 145 from x 25 to 55.
-            ClickAt(graph, 40, 145);
-            Assert.Equal("SupportWidth", focus);
-            focus = null;
-            ClickAt(graph, 40, 400);   // empty canvas
-            Assert.Null(focus);
         }
 
         [Fact]

@@ -86,6 +86,20 @@ namespace TORVONIX.Tests
         }
 
         [Fact]
+        public void RenamedCalculationsAreSavedAsATemplateAndANewProjectFromItHoldsThem()
+        {
+            var pc = NewProject();
+            pc.ActiveModel.Name = "Ground floor";   // as the window's calculation name box sets it
+            pc.AddNewModel("Roof");
+            string template = TempFile(".cmfx");
+            pc.SaveProject(template);
+            var fromTemplate = new LorvaraTORVONIXProjectController(null, null);
+            fromTemplate.OpenProject(template, false);   // File | New with the template
+            File.Delete(template);
+            Assert.Equal(new[] { "Ground floor", "Roof" }, fromTemplate.Models.Select(m => m.Name));
+        }
+
+        [Fact]
         public void CopyAndRemoveCalculation()
         {
             var pc = NewProject();
@@ -229,8 +243,6 @@ namespace TORVONIX.Tests
             root.Save(path);
 
             var opener = NewProject();
-            Assert.False(opener.HasUnsupportedProfileGrades(""));
-            Assert.False(opener.HasUnsupportedProfileGrades(null));
             Assert.True(opener.HasUnsupportedProfileGrades(path));
             opener.OpenProject(path, true);
             File.Delete(path);

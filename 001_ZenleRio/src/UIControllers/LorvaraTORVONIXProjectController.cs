@@ -28,15 +28,15 @@ namespace ZenleRio.UIControllers
         /// <summary> Names raised while the active model changes, so bound inputs re-read it </summary>
         private static readonly string[] ModelPropertyNames =
         {
-            nameof(SpanType), nameof(SpanLength1), nameof(SpanLength2), nameof(EqualSpans), nameof(SupportWidth),
-            nameof(DeckPropWidth), nameof(DeckProppingNumber), nameof(SlabContinuity), nameof(SlabDepth),
-            nameof(ProfileName), nameof(ProfileThk), nameof(IsPermanentShuttering), nameof(ReinforcementType),
-            nameof(MeshType), nameof(MeshLayer), nameof(MeshCover), nameof(StudDiameter), nameof(BarAxisDistance),
-            nameof(BarDiameter), nameof(ApplyAddLoading), nameof(ParallelLoadCount), nameof(PerpendicularLoadCount),
-            nameof(PointLoadCount), nameof(Details_IsExpanded), nameof(GA_IsEnabled), nameof(GA_IsExpanded),
-            nameof(Loading_IsEnabled), nameof(Loading_IsExpanded), nameof(Profile_IsEnabled), nameof(Profile_IsExpanded),
-            nameof(Slab_IsEnabled), nameof(Slab_IsExpanded), nameof(Analysis_IsEnabled), nameof(Analysis_IsExpanded),
-            nameof(IsAnalysed), nameof(Output)
+            LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.SpanType), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.SpanLength1), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.SpanLength2), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.EqualSpans), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.SupportWidth),
+            LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.DeckPropWidth), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.DeckProppingNumber), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.SlabContinuity), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.SlabDepth),
+            LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.ProfileName), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.ProfileThk), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.IsPermanentShuttering), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.ReinforcementType),
+            LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.MeshType), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.MeshLayer), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.MeshCover), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.StudDiameter), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.BarAxisDistance),
+            LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.BarDiameter), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.ApplyAddLoading), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.ParallelLoadCount), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.PerpendicularLoadCount),
+            LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.PointLoadCount), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.Details_IsExpanded), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.GA_IsEnabled), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.GA_IsExpanded),
+            LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.Loading_IsEnabled), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.Loading_IsExpanded), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.Profile_IsEnabled), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.Profile_IsExpanded),
+            LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.Slab_IsEnabled), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.Slab_IsExpanded), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.Analysis_IsEnabled), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.Analysis_IsExpanded),
+            LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.IsAnalysed), LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.Output)
         };
 
         private readonly Func<bool> m_ConfirmCodeChange;
@@ -75,9 +75,9 @@ namespace ZenleRio.UIControllers
                 m_Project = value;
                 ValidateAll();
                 m_SavedData = ProjectData();
-                OnPropertyChanged(nameof(Project));
-                OnPropertyChanged(nameof(Models));
-                OnPropertyChanged(nameof(DesignCode));
+                OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.Project));
+                OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.Models));
+                OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.DesignCode));
             }
         }
 
@@ -108,7 +108,7 @@ namespace ZenleRio.UIControllers
                 {
                     m_IsChangingActiveModel = false;
                 }
-                OnPropertyChanged(nameof(ActiveModel));
+                OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.ActiveModel));
             }
         }
 
@@ -176,8 +176,6 @@ namespace ZenleRio.UIControllers
         /// <summary> True when a model of the file uses a steel grade the installed version does not offer </summary>
         public bool HasUnsupportedProfileGrades(string fileName)
         {
-            if (string.IsNullOrEmpty(fileName) || !File.Exists(fileName))
-                return false;
             LorvaraTORVONIXProject project = new LorvaraTORVONIXFileManager().Open(fileName);
             return project.Models.Any(m => !IsSupportedGrade(m));
         }
@@ -222,7 +220,7 @@ namespace ZenleRio.UIControllers
             m_ValidationResults.Remove(model);
             if (wasActive)
                 ActiveModel = m_Project.Models.Count == 0 ? null : m_Project.Models[Math.Min(index, m_Project.Models.Count - 1)];
-            OnPropertyChanged(nameof(ValidationResults));
+            OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.ValidationResults));
         }
 
         #endregion
@@ -261,7 +259,7 @@ namespace ZenleRio.UIControllers
         public void AnalyseActiveModel()
         {
             Analyse(m_ActiveModel);
-            OnPropertyChanged(nameof(AnalysisStatus));
+            OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.AnalysisStatus));
         }
 
         /// <summary> Analyses every model that is valid and whose input pages were all visited </summary>
@@ -272,8 +270,8 @@ namespace ZenleRio.UIControllers
                 if (model.EnvironmentSettings.IsVisited && Validate(model).IsValid)
                     Analyse(model);
             }
-            OnPropertyChanged(nameof(ValidationResults));
-            OnPropertyChanged(nameof(AnalysisStatus));
+            OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.ValidationResults));
+            OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.AnalysisStatus));
         }
 
         public bool IsAnalysed
@@ -312,19 +310,19 @@ namespace ZenleRio.UIControllers
                     ClearAnalysis(model);
                 }
                 ValidateAll();
-                OnPropertyChanged(nameof(DesignCode));
+                OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.DesignCode));
                 if (m_ActiveModel != null)
                     foreach (string name in ModelPropertyNames)
                         OnPropertyChanged(name);
-                OnPropertyChanged(nameof(AnalysisStatus));
-                OnPropertyChanged(nameof(ValidationResults));
+                OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.AnalysisStatus));
+                OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.ValidationResults));
             }
         }
 
         /// <summary> Re-announces the unchanged design code so a selector moved by the user goes back </summary>
         public void RestorePreviousDesignCode()
         {
-            OnPropertyChanged(nameof(DesignCode));
+            OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.DesignCode));
         }
 
         #endregion
@@ -339,7 +337,7 @@ namespace ZenleRio.UIControllers
                 if (value is null || m_ActiveModel.SpanData.SpanType == value) return;
                 m_ActiveModel.SpanData.SpanType = value;
                 LorvaraTORVONIXModelFactory.ResetMinConstLoad(m_ActiveModel);
-                InputChanged(nameof(SpanType));
+                InputChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.SpanType));
             }
         }
 
@@ -353,10 +351,10 @@ namespace ZenleRio.UIControllers
                 if (m_ActiveModel.SpanData.EqualSpans)
                 {
                     m_ActiveModel.SpanData.SpanLength2 = value;
-                    OnPropertyChanged(nameof(SpanLength2));
+                    OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.SpanLength2));
                 }
                 LorvaraTORVONIXModelFactory.ResetMinConstLoad(m_ActiveModel);
-                InputChanged(nameof(SpanLength1));
+                InputChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.SpanLength1));
             }
         }
 
@@ -368,7 +366,7 @@ namespace ZenleRio.UIControllers
                 if (m_ActiveModel.SpanData.SpanLength2 == value) return;
                 m_ActiveModel.SpanData.SpanLength2 = value;
                 LorvaraTORVONIXModelFactory.ResetMinConstLoad(m_ActiveModel);
-                InputChanged(nameof(SpanLength2));
+                InputChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.SpanLength2));
             }
         }
 
@@ -382,7 +380,7 @@ namespace ZenleRio.UIControllers
                 m_ActiveModel.SpanData.EqualSpans = value;
                 if (value)
                     SpanLength2 = SpanLength1;
-                InputChanged(nameof(EqualSpans));
+                InputChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.EqualSpans));
             }
         }
 
@@ -393,7 +391,7 @@ namespace ZenleRio.UIControllers
             {
                 if (m_ActiveModel.SpanData.SupportWidth == value) return;
                 m_ActiveModel.SpanData.SupportWidth = value;
-                InputChanged(nameof(SupportWidth));
+                InputChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.SupportWidth));
             }
         }
 
@@ -404,7 +402,7 @@ namespace ZenleRio.UIControllers
             {
                 if (m_ActiveModel.SpanData.DeckPropWidth == value) return;
                 m_ActiveModel.SpanData.DeckPropWidth = value;
-                InputChanged(nameof(DeckPropWidth));
+                InputChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.DeckPropWidth));
             }
         }
 
@@ -415,7 +413,7 @@ namespace ZenleRio.UIControllers
             {
                 if (value is null || m_ActiveModel.SpanData.DeckProppingNumber == value) return;
                 m_ActiveModel.SpanData.DeckProppingNumber = value;
-                InputChanged(nameof(DeckProppingNumber));
+                InputChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.DeckProppingNumber));
             }
         }
 
@@ -426,7 +424,7 @@ namespace ZenleRio.UIControllers
             {
                 if (value is null || m_ActiveModel.SlabData.Continuity == value) return;
                 m_ActiveModel.SlabData.Continuity = value;
-                InputChanged(nameof(SlabContinuity));
+                InputChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.SlabContinuity));
             }
         }
 
@@ -437,7 +435,7 @@ namespace ZenleRio.UIControllers
             {
                 if (m_ActiveModel.SlabData.Depth == value) return;
                 m_ActiveModel.SlabData.Depth = value;
-                InputChanged(nameof(SlabDepth));
+                InputChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.SlabDepth));
             }
         }
 
@@ -453,9 +451,9 @@ namespace ZenleRio.UIControllers
                     m_ActiveModel.ProfileData.Grade = LorvaraTORVONIXResourceDefaults.Instance.FindStringDefault("ProfileGrade");
                 ResetProfileThk(m_ActiveModel);
                 m_ActiveModel.SlabData.Depth = LorvaraTORVONIXModelFactory.GetDefaultSlabDepth(m_ActiveModel);
-                OnPropertyChanged(nameof(ProfileThk));
-                OnPropertyChanged(nameof(SlabDepth));
-                InputChanged(nameof(ProfileName));
+                OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.ProfileThk));
+                OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.SlabDepth));
+                InputChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.ProfileName));
             }
         }
 
@@ -466,7 +464,7 @@ namespace ZenleRio.UIControllers
             {
                 if (m_ActiveModel.ProfileData.Thk == value) return;
                 m_ActiveModel.ProfileData.Thk = value;
-                InputChanged(nameof(ProfileThk));
+                InputChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.ProfileThk));
             }
         }
 
@@ -477,7 +475,7 @@ namespace ZenleRio.UIControllers
             {
                 if (value is null || m_ActiveModel.ProfileData.PermanentShuttering == value) return;
                 m_ActiveModel.ProfileData.PermanentShuttering = value;
-                InputChanged(nameof(IsPermanentShuttering));
+                InputChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.IsPermanentShuttering));
             }
         }
 
@@ -491,8 +489,8 @@ namespace ZenleRio.UIControllers
                 if (value == LorvaraTORVONIXReinforcementType.Fibre && m_ActiveModel.ReinforcementData.FibreDosage is null)
                     m_ActiveModel.ReinforcementData.FibreDosage = LorvaraTORVONIXModelFactory.GetDefaultFibreDosage(m_ActiveModel);
                 m_ActiveModel.SlabData.Depth = LorvaraTORVONIXModelFactory.GetDefaultSlabDepth(m_ActiveModel);
-                OnPropertyChanged(nameof(SlabDepth));
-                InputChanged(nameof(ReinforcementType));
+                OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.SlabDepth));
+                InputChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.ReinforcementType));
             }
         }
 
@@ -503,7 +501,7 @@ namespace ZenleRio.UIControllers
             {
                 if (value is null || m_ActiveModel.ReinforcementData.MeshType == value) return;
                 m_ActiveModel.ReinforcementData.MeshType = value;
-                InputChanged(nameof(MeshType));
+                InputChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.MeshType));
             }
         }
 
@@ -514,7 +512,7 @@ namespace ZenleRio.UIControllers
             {
                 if (value is null || m_ActiveModel.ReinforcementData.MeshLayer == value) return;
                 m_ActiveModel.ReinforcementData.MeshLayer = value;
-                InputChanged(nameof(MeshLayer));
+                InputChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.MeshLayer));
             }
         }
 
@@ -525,7 +523,7 @@ namespace ZenleRio.UIControllers
             {
                 if (m_ActiveModel.ReinforcementData.MeshCover == value) return;
                 m_ActiveModel.ReinforcementData.MeshCover = value;
-                InputChanged(nameof(MeshCover));
+                InputChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.MeshCover));
             }
         }
 
@@ -537,8 +535,8 @@ namespace ZenleRio.UIControllers
                 if (value is null || m_ActiveModel.StutData.Diameter == value) return;
                 m_ActiveModel.StutData.Diameter = value;
                 m_ActiveModel.SlabData.Depth = LorvaraTORVONIXModelFactory.GetDefaultSlabDepth(m_ActiveModel);
-                OnPropertyChanged(nameof(SlabDepth));
-                InputChanged(nameof(StudDiameter));
+                OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.SlabDepth));
+                InputChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.StudDiameter));
             }
         }
 
@@ -549,7 +547,7 @@ namespace ZenleRio.UIControllers
             {
                 if (m_ActiveModel.BarData.AxisDistance == value) return;
                 m_ActiveModel.BarData.AxisDistance = value;
-                InputChanged(nameof(BarAxisDistance));
+                InputChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.BarAxisDistance));
             }
         }
 
@@ -560,7 +558,7 @@ namespace ZenleRio.UIControllers
             {
                 if (value is null || m_ActiveModel.BarData.Diameter == value) return;
                 m_ActiveModel.BarData.Diameter = value;
-                InputChanged(nameof(BarDiameter));
+                InputChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.BarDiameter));
             }
         }
 
@@ -571,7 +569,7 @@ namespace ZenleRio.UIControllers
             {
                 if (m_ActiveModel.ApplyAddLoading == value) return;
                 m_ActiveModel.ApplyAddLoading = value;
-                InputChanged(nameof(ApplyAddLoading));
+                InputChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.ApplyAddLoading));
             }
         }
 
@@ -579,19 +577,19 @@ namespace ZenleRio.UIControllers
         public int ParallelLoadCount
         {
             get { return m_ActiveModel.AdditionalParallelLoads.Count; }
-            set { SetLoadCount(m_ActiveModel.AdditionalParallelLoads, value, nameof(ParallelLoadCount)); }
+            set { SetLoadCount(m_ActiveModel.AdditionalParallelLoads, value, LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.ParallelLoadCount)); }
         }
 
         public int PerpendicularLoadCount
         {
             get { return m_ActiveModel.AdditionalPerpendicularLoads.Count; }
-            set { SetLoadCount(m_ActiveModel.AdditionalPerpendicularLoads, value, nameof(PerpendicularLoadCount)); }
+            set { SetLoadCount(m_ActiveModel.AdditionalPerpendicularLoads, value, LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.PerpendicularLoadCount)); }
         }
 
         public int PointLoadCount
         {
             get { return m_ActiveModel.AdditionalPointLoads.Count; }
-            set { SetLoadCount(m_ActiveModel.AdditionalPointLoads, value, nameof(PointLoadCount)); }
+            set { SetLoadCount(m_ActiveModel.AdditionalPointLoads, value, LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.PointLoadCount)); }
         }
 
         #endregion
@@ -603,49 +601,49 @@ namespace ZenleRio.UIControllers
         public bool Details_IsExpanded
         {
             get { return m_ActiveModel.EnvironmentSettings.Details_IsExpanded; }
-            set { SetSection(ref m_ActiveModel.EnvironmentSettings.Details_IsExpanded, value, nameof(Details_IsExpanded), ref m_ActiveModel.EnvironmentSettings.GA_IsEnabled, nameof(GA_IsEnabled)); }
+            set { SetSection(ref m_ActiveModel.EnvironmentSettings.Details_IsExpanded, value, LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.Details_IsExpanded), ref m_ActiveModel.EnvironmentSettings.GA_IsEnabled, LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.GA_IsEnabled)); }
         }
 
         public bool GA_IsEnabled
         {
             get { return m_ActiveModel.EnvironmentSettings.GA_IsEnabled; }
-            set { m_ActiveModel.EnvironmentSettings.GA_IsEnabled = value; OnPropertyChanged(nameof(GA_IsEnabled)); }
+            set { m_ActiveModel.EnvironmentSettings.GA_IsEnabled = value; OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.GA_IsEnabled)); }
         }
 
         public bool GA_IsExpanded
         {
             get { return m_ActiveModel.EnvironmentSettings.GA_IsExpanded; }
-            set { SetSection(ref m_ActiveModel.EnvironmentSettings.GA_IsExpanded, value, nameof(GA_IsExpanded), ref m_ActiveModel.EnvironmentSettings.Loading_IsEnabled, nameof(Loading_IsEnabled)); }
+            set { SetSection(ref m_ActiveModel.EnvironmentSettings.GA_IsExpanded, value, LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.GA_IsExpanded), ref m_ActiveModel.EnvironmentSettings.Loading_IsEnabled, LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.Loading_IsEnabled)); }
         }
 
         public bool Loading_IsEnabled
         {
             get { return m_ActiveModel.EnvironmentSettings.Loading_IsEnabled; }
-            set { m_ActiveModel.EnvironmentSettings.Loading_IsEnabled = value; OnPropertyChanged(nameof(Loading_IsEnabled)); }
+            set { m_ActiveModel.EnvironmentSettings.Loading_IsEnabled = value; OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.Loading_IsEnabled)); }
         }
 
         public bool Loading_IsExpanded
         {
             get { return m_ActiveModel.EnvironmentSettings.Loading_IsExpanded; }
-            set { SetSection(ref m_ActiveModel.EnvironmentSettings.Loading_IsExpanded, value, nameof(Loading_IsExpanded), ref m_ActiveModel.EnvironmentSettings.Profile_IsEnabled, nameof(Profile_IsEnabled)); }
+            set { SetSection(ref m_ActiveModel.EnvironmentSettings.Loading_IsExpanded, value, LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.Loading_IsExpanded), ref m_ActiveModel.EnvironmentSettings.Profile_IsEnabled, LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.Profile_IsEnabled)); }
         }
 
         public bool Profile_IsEnabled
         {
             get { return m_ActiveModel.EnvironmentSettings.Profile_IsEnabled; }
-            set { m_ActiveModel.EnvironmentSettings.Profile_IsEnabled = value; OnPropertyChanged(nameof(Profile_IsEnabled)); }
+            set { m_ActiveModel.EnvironmentSettings.Profile_IsEnabled = value; OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.Profile_IsEnabled)); }
         }
 
         public bool Profile_IsExpanded
         {
             get { return m_ActiveModel.EnvironmentSettings.Profile_IsExpanded; }
-            set { SetSection(ref m_ActiveModel.EnvironmentSettings.Profile_IsExpanded, value, nameof(Profile_IsExpanded), ref m_ActiveModel.EnvironmentSettings.Slab_IsEnabled, nameof(Slab_IsEnabled)); }
+            set { SetSection(ref m_ActiveModel.EnvironmentSettings.Profile_IsExpanded, value, LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.Profile_IsExpanded), ref m_ActiveModel.EnvironmentSettings.Slab_IsEnabled, LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.Slab_IsEnabled)); }
         }
 
         public bool Slab_IsEnabled
         {
             get { return m_ActiveModel.EnvironmentSettings.Slab_IsEnabled; }
-            set { m_ActiveModel.EnvironmentSettings.Slab_IsEnabled = value; OnPropertyChanged(nameof(Slab_IsEnabled)); }
+            set { m_ActiveModel.EnvironmentSettings.Slab_IsEnabled = value; OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.Slab_IsEnabled)); }
         }
 
         /// <summary> Opening the slab section marks it visited, which turns on the reinforcement checks </summary>
@@ -654,12 +652,12 @@ namespace ZenleRio.UIControllers
             get { return m_ActiveModel.EnvironmentSettings.Slab_IsExpanded; }
             set
             {
-                SetSection(ref m_ActiveModel.EnvironmentSettings.Slab_IsExpanded, value, nameof(Slab_IsExpanded), ref m_ActiveModel.EnvironmentSettings.Analysis_IsEnabled, nameof(Analysis_IsEnabled));
+                SetSection(ref m_ActiveModel.EnvironmentSettings.Slab_IsExpanded, value, LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.Slab_IsExpanded), ref m_ActiveModel.EnvironmentSettings.Analysis_IsEnabled, LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.Analysis_IsEnabled));
                 if (value && !m_ActiveModel.EnvironmentSettings.Slab_IsVisited)
                 {
                     m_ActiveModel.EnvironmentSettings.Slab_IsVisited = true;
                     Validate(m_ActiveModel);
-                    OnPropertyChanged(nameof(ValidationResults));
+                    OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.ValidationResults));
                 }
             }
         }
@@ -667,7 +665,7 @@ namespace ZenleRio.UIControllers
         public bool Analysis_IsEnabled
         {
             get { return m_ActiveModel.EnvironmentSettings.Analysis_IsEnabled; }
-            set { m_ActiveModel.EnvironmentSettings.Analysis_IsEnabled = value; OnPropertyChanged(nameof(Analysis_IsEnabled)); }
+            set { m_ActiveModel.EnvironmentSettings.Analysis_IsEnabled = value; OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.Analysis_IsEnabled)); }
         }
 
         /// <summary> The analysis section is the last page, so opening it completes the visit </summary>
@@ -679,7 +677,7 @@ namespace ZenleRio.UIControllers
                 m_ActiveModel.EnvironmentSettings.Analysis_IsExpanded = value;
                 if (value)
                     m_ActiveModel.EnvironmentSettings.IsVisited = true;
-                OnPropertyChanged(nameof(Analysis_IsExpanded));
+                OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.Analysis_IsExpanded));
             }
         }
 
@@ -691,7 +689,7 @@ namespace ZenleRio.UIControllers
         {
             Project = project;
             ActiveModel = activeModel;
-            OnPropertyChanged(nameof(ValidationResults));
+            OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.ValidationResults));
         }
 
         /// <summary> The saved data of the project, less the window state, for change tracking </summary>
@@ -791,9 +789,9 @@ namespace ZenleRio.UIControllers
         private void ActiveModelChanged()
         {
             if (ClearAnalysis(m_ActiveModel))
-                OnPropertyChanged(nameof(AnalysisStatus));
+                OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.AnalysisStatus));
             Validate(m_ActiveModel);
-            OnPropertyChanged(nameof(ValidationResults));
+            OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.ValidationResults));
         }
 
         private void SetSection(ref bool expanded, bool value, string name, ref bool nextEnabled, string nextName)

@@ -39,7 +39,12 @@ namespace TalveLio.MainWindowParts
             Content = m_Counts;
         }
 
-        public ObservableCollection<ErrorListDataEntry> Entries { get; } = new ObservableCollection<ErrorListDataEntry>();
+        private readonly ObservableCollection<ErrorListDataEntry> m_Entries = new ObservableCollection<ErrorListDataEntry>();
+
+        public ObservableCollection<ErrorListDataEntry> Entries
+        {
+            get { return m_Entries; }
+        }
 
         /// <summary>
         /// Rebuilds the rows from every calculation's validation results.

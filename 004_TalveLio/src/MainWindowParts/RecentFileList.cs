@@ -22,7 +22,12 @@ namespace TalveLio.MainWindowParts
                     RecentFiles.Add(file);
         }
 
-        public ObservableCollection<string> RecentFiles { get; } = new ObservableCollection<string>();
+        private readonly ObservableCollection<string> m_RecentFiles = new ObservableCollection<string>();
+
+        public ObservableCollection<string> RecentFiles
+        {
+            get { return m_RecentFiles; }
+        }
 
         public void InsertFile(string path)
         {
@@ -42,7 +47,17 @@ namespace TalveLio.MainWindowParts
     /// </summary>
     public class MainWindowMenu : System.Windows.Controls.Menu
     {
-        public RecentFileList RecentFileList { get; } = new RecentFileList("RecentFiles");
-        public RecentFileList TemplateList { get; } = new RecentFileList("Templates");
+        private readonly RecentFileList m_RecentFileList = new RecentFileList("RecentFiles");
+        private readonly RecentFileList m_TemplateList = new RecentFileList("Templates");
+
+        public RecentFileList RecentFileList
+        {
+            get { return m_RecentFileList; }
+        }
+
+        public RecentFileList TemplateList
+        {
+            get { return m_TemplateList; }
+        }
     }
 }

@@ -47,7 +47,12 @@ namespace TORVONIXReportGenerator.Core
 
     public class EmbeddedImages : IElement
     {
-        public Collection<EmbeddedImage> Collection { get; } = new Collection<EmbeddedImage>();
+        private readonly Collection<EmbeddedImage> m_Collection = new Collection<EmbeddedImage>();
+
+        public Collection<EmbeddedImage> Collection
+        {
+            get { return m_Collection; }
+        }
 
         /// <summary>
         /// Null when no image has the name.

@@ -57,7 +57,12 @@ namespace TORVONIXReportGenerator.Core
         private readonly List<ReportSection> m_ReportSections = new List<ReportSection>();
         private readonly List<DataSet> m_DataSets = new List<DataSet>();
 
-        public EmbeddedImages EmbeddedImages { get; } = new EmbeddedImages();
+        private readonly EmbeddedImages m_EmbeddedImages = new EmbeddedImages();
+
+        public EmbeddedImages EmbeddedImages
+        {
+            get { return m_EmbeddedImages; }
+        }
 
         public void AddReportSection(ReportSection section)
         {

@@ -1,7 +1,6 @@
 Option Strict Off
 Option Explicit On
 Imports lorvara_EC_CommonLib.lorvaraEurocodeTypes
-Imports lorvara_EC_CommonLib.lorvaraEurocodeLibrary.EC_slab_member_check
 
 Namespace PRISAVIA_DLL
 Partial Public Class PRISAVIA

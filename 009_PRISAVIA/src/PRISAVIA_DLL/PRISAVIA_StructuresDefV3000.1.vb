@@ -1345,7 +1345,7 @@ Partial Public Class PRISAVIA
 
     <ComVisible(True)> Public Property deck_xcrit() As Single
         Get
-            deck_xcrit = Deck.xcrit
+            deck_xcrit = ldeck_xcrit
         End Get
         Set(ByVal Value As Single)
             ldeck_xcrit = Value

@@ -8,18 +8,19 @@ using ZenleRio.UIControllers;
 
 namespace TORVONIX.Tests
 {
-    /// <summary> The normal stage of a default calculation, from the controller to the analysis output </summary>
-    public class NormalStageOutputTests
+    /// <summary> The normal stage and fire check of a default calculation, from the controller to the analysis output </summary>
+    public class AnalysisOutputTests
     {
         [Theory]
         [InlineData(0)]
         [InlineData(1)]
-        public void NormalStageReachesTheOutput(int code)
+        public void NormalStageAndFireReachTheOutput(int code)
         {
             var designCode = code == 0 ? LorvaraTORVONIXDesignCode.BS5950 : LorvaraTORVONIXDesignCode.Eurocode;
             var model = LorvaraTORVONIXModelFactory.CreateModel("Calculation 1", LorvaraTORVONIXCurVersion.TORVONIX, LorvaraTORVONIXLocale.UK, designCode);
-
+            // the user's choices; the mesh + deck fire method needs the mesh continuous over a support
             model.ReinforcementData.ReinforcementType = LorvaraTORVONIXReinforcementType.Mesh;
+            model.SlabData.Continuity = LorvaraTORVONIXSlabContinuity.ENDSPAN;
 
             LorvaraCMFGDAOutput output = new LorvaraCMFGDAController().Analyse(model);
 
@@ -35,6 +36,11 @@ namespace TORVONIX.Tests
             Assert.Equal(51, output.BendingMomentDiagramData.Yi.Count);
             Assert.Equal(-output.ns_Map, output.BendingMomentDiagramData.MinY, 2);
             Assert.Equal(-(output.ns_def + output.ns_defA + output.ns_defpr), output.DeflectionDiagramData.MinY, 2);
+
+            var fire = Assert.Single(output.FireStage.UnityFactors);
+            Assert.Equal(LorvaraTORVONIXUnityFactorType.Fire, fire.Type);
+            Assert.True(output.fire_Mr > 0 && fire.Value > 0);
+            Assert.Equal(output.fire_Ma / output.fire_Mr, fire.Value, 4);
         }
     }
 }
