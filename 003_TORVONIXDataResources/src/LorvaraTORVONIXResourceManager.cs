@@ -533,11 +533,16 @@ namespace TORVONIXDataResources
             //No profile found.
             throw new NotSupportedException();
         }
+
+        private static List<LorvaraTORVONIXFibreType> m_FibreTypes;
+
         /// <summary>
-        /// Loads the fibre types, one per FibreType element of the fibre type data file.
+        /// Loads the fibre types, one per FibreType element of the fibre type data file, once: every
+        /// caller shares the same objects, so a calculation's fibre type is an item of the lists shown.
         /// </summary>
         public static List<LorvaraTORVONIXFibreType> LoadFibreTypeData()
         {
+            if (m_FibreTypes != null) return m_FibreTypes;
             var res = new List<LorvaraTORVONIXFibreType>();
             foreach (var x in XDocument.Load(LorvaraTORVONIXSharedFun.GetResourceStream(torvonixFibreTypeFile)).Descendants("FibreType"))
             {
@@ -546,7 +551,7 @@ namespace TORVONIXDataResources
                     double.Parse(x.Attribute("c4").Value), double.Parse(x.Attribute("g4").Value), double.Parse(x.Attribute("m4").Value),
                     x.Attribute("AssociatedSynFibreName").Value, x.Attribute("AssociatedSynFibreDosage").Value));
             }
-            return res;
+            return m_FibreTypes = res;
         }
 
         #region Privates for resource loading

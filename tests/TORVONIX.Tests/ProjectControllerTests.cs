@@ -72,6 +72,7 @@ namespace TORVONIX.Tests
             // a fibre calculation saved before any dosage was chosen
             pc.Models[1].ReinforcementData.ReinforcementType = LorvaraTORVONIXReinforcementType.Fibre;
             pc.Models[1].ReinforcementData.FibreDosage = null;
+            pc.Models[1].ReinforcementData.FibreType = LorvaraTORVONIXResourceManager.LoadFibreTypeData()[1];
             Assert.True(pc.HasProjectDataChanged);
 
             string path = TempFile(".cmfx");
@@ -83,6 +84,8 @@ namespace TORVONIX.Tests
 
             Assert.Equal(Xml(pc.Project), Xml(opened.Project));
             Assert.Equal(pc.ActiveModel.GUID, opened.ActiveModel.GUID);
+            // the Fibre Type box shows the opened fibre type only when it is one of the box's items
+            Assert.Contains(opened.Models[1].ReinforcementData.FibreType, LorvaraTORVONIXResourceManager.LoadFibreTypeData());
         }
 
         [Fact]
@@ -264,6 +267,7 @@ namespace TORVONIX.Tests
             Assert.Same(LorvaraTORVONIXDesignCode.BS5950, model.DesignCode);
 
             answer = true;
+            raised.Clear();
             pc.DesignCode = LorvaraTORVONIXDesignCode.Eurocode;
             Assert.Same(LorvaraTORVONIXDesignCode.Eurocode, pc.Project.DesignCode);
             Assert.Same(LorvaraTORVONIXDesignCode.Eurocode, model.DesignCode);
@@ -272,6 +276,7 @@ namespace TORVONIX.Tests
             Assert.Equal(LorvaraTORVONIXResourceDefaults.Instance.FindRange("Eurocode_MeshYield").Default.Value, model.ReinforcementData.MeshYield);
             Assert.True(pc.ValidationResults[model].IsValid, string.Join("; ", Messages(pc).Select(m => m.Msg)));
             Assert.Contains("DesignCode", raised);
+            Assert.Contains("ActiveModel", raised);   // inputs bound to the model's data re-read it
         }
 
         [Fact]

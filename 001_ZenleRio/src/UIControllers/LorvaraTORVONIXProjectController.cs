@@ -311,9 +311,9 @@ namespace ZenleRio.UIControllers
                 }
                 ValidateAll();
                 OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.DesignCode));
+                // Inputs bound to the model's data re-read it, as after switching calculations.
                 if (m_ActiveModel != null)
-                    foreach (string name in ModelPropertyNames)
-                        OnPropertyChanged(name);
+                    ActiveModel = m_ActiveModel;
                 OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.AnalysisStatus));
                 OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.ValidationResults));
             }
@@ -786,7 +786,8 @@ namespace ZenleRio.UIControllers
             ActiveModelChanged();
         }
 
-        private void ActiveModelChanged()
+        /// <summary> After an edit of the active model's data: drop its analysis and validate it again; the window calls it for inputs bound to that data </summary>
+        public void ActiveModelChanged()
         {
             if (ClearAnalysis(m_ActiveModel))
                 OnPropertyChanged(LorvaraReflectProUtil.GetProName<LorvaraTORVONIXProjectController>(s => s.AnalysisStatus));

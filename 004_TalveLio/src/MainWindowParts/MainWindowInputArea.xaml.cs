@@ -4,6 +4,7 @@ using System.Linq;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Controls.Primitives;
+using System.Windows.Data;
 using System.Windows.Documents;
 using System.Windows.Input;
 using TORVONIXDataModel;
@@ -78,6 +79,15 @@ namespace TalveLio.MainWindowParts
       combParNum.ItemsSource = new[] { 0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10 };
       combPerNum.ItemsSource = new[] { 0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10 };
       combPointNum.ItemsSource = new[] { 0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10 };
+    }
+
+    /// <summary>
+    /// An input bound to the active model's data was edited: the controller drops the analysis and
+    /// validates again, as after an edit of its own inputs.
+    /// </summary>
+    private void ModelData_SourceUpdated(object sender, DataTransferEventArgs e)
+    {
+      ((WindowViewModelBase)DataContext).ProjectController.ActiveModelChanged();
     }
 
     #endregion
