@@ -4,6 +4,7 @@ using TORVONIXShared;
 using TORVONIXShared.DataStructure;
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 using System.Text;
 using System.Xml.Linq;
@@ -446,21 +447,21 @@ namespace ZenleRio.IO
                     if (type == LorvaraTORVONIXLoad.AdditionalLoadType.Parallel.ToString())
                     {
                         load = new LorvaraTORVONIXParallelLoad();
-                        ((LorvaraTORVONIXParallelLoad)load).StartDistance = double.Parse(AdditionalLoad.Element("StartDistance").Value);
-                        ((LorvaraTORVONIXParallelLoad)load).EndDistance = double.Parse(AdditionalLoad.Element("EndDistance").Value);
+                        ((LorvaraTORVONIXParallelLoad)load).StartDistance = double.Parse(AdditionalLoad.Element("StartDistance").Value, CultureInfo.InvariantCulture);
+                        ((LorvaraTORVONIXParallelLoad)load).EndDistance = double.Parse(AdditionalLoad.Element("EndDistance").Value, CultureInfo.InvariantCulture);
                         model.AdditionalParallelLoads.Add((LorvaraTORVONIXParallelLoad)load);
                     }
                     else if (type == LorvaraTORVONIXLoad.AdditionalLoadType.Perpendicular.ToString())
                     {
                         load = new LorvaraTORVONIXPerpendicularLoad();
-                        ((LorvaraTORVONIXPerpendicularLoad)load).Location = double.Parse(AdditionalLoad.Element("Location").Value);
+                        ((LorvaraTORVONIXPerpendicularLoad)load).Location = double.Parse(AdditionalLoad.Element("Location").Value, CultureInfo.InvariantCulture);
                         model.AdditionalPerpendicularLoads.Add((LorvaraTORVONIXPerpendicularLoad)load);
                     }
                     else if (type == LorvaraTORVONIXLoad.AdditionalLoadType.Point.ToString())
                     {
                         load = new LorvaraTORVONIXPointLoad();
-                        ((LorvaraTORVONIXPointLoad)load).Length = double.Parse(AdditionalLoad.Element("Length").Value);
-                        ((LorvaraTORVONIXPointLoad)load).Location = double.Parse(AdditionalLoad.Element("Location").Value);
+                        ((LorvaraTORVONIXPointLoad)load).Length = double.Parse(AdditionalLoad.Element("Length").Value, CultureInfo.InvariantCulture);
+                        ((LorvaraTORVONIXPointLoad)load).Location = double.Parse(AdditionalLoad.Element("Location").Value, CultureInfo.InvariantCulture);
                         model.AdditionalPointLoads.Add((LorvaraTORVONIXPointLoad)load);
                     }
                     else
@@ -472,10 +473,10 @@ namespace ZenleRio.IO
                     // list. This is fine because the list holds the same object.
                     load.Name = AdditionalLoad.Element("Name").Value;
                     load.Number = int.Parse(AdditionalLoad.Element("Number").Value);
-                    load.LiveComponenet = double.Parse(AdditionalLoad.Element("LiveComponenet").Value);
-                    load.SuperDeadComponent = double.Parse(AdditionalLoad.Element("SuperDeadComponent").Value);
-                    load.Width = double.Parse(AdditionalLoad.Element("Width").Value);
-                    load.Thickness = double.Parse(AdditionalLoad.Element("Thickness").Value);
+                    load.LiveComponenet = double.Parse(AdditionalLoad.Element("LiveComponenet").Value, CultureInfo.InvariantCulture);
+                    load.SuperDeadComponent = double.Parse(AdditionalLoad.Element("SuperDeadComponent").Value, CultureInfo.InvariantCulture);
+                    load.Width = double.Parse(AdditionalLoad.Element("Width").Value, CultureInfo.InvariantCulture);
+                    load.Thickness = double.Parse(AdditionalLoad.Element("Thickness").Value, CultureInfo.InvariantCulture);
                     load.Color = AdditionalLoad.Element("Color").Value;
                 }
             }
@@ -574,12 +575,12 @@ namespace ZenleRio.IO
 
         /// <summary>
         /// Empty or whitespace values read as 0; any other text must parse as a double, using the
-        /// current culture.
+        /// invariant culture.
         /// </summary>
         public double GetDoubleValue(XElement root, string cat, string pro)
         {
             string value = GetStringValue(root, cat, pro);
-            return string.IsNullOrWhiteSpace(value) ? 0 : double.Parse(value);
+            return string.IsNullOrWhiteSpace(value) ? 0 : double.Parse(value, CultureInfo.InvariantCulture);
         }
         /// <summary>
         /// Empty or whitespace values read as false; other text must be "true" or "false" in any
