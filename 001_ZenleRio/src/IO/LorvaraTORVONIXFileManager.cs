@@ -90,9 +90,10 @@ namespace ZenleRio.IO
     /// <param name="version"> The Format version to compare with </param>
     private static bool IsOlderOrEqualFormat(string version)
     {
-      // The whole version string is parsed as one double, so "3.0.1" throws, and "3.10" equals
-      // 3.1, which is above 3.0 and is refused.
-      if (double.Parse(version) <= double.Parse("3.0")) return true;
+      // The string is compared as a version, part by part, so "3.0.1" and "3.10" are both above
+      // 3.0 and are refused.
+      Version parsed = Version.Parse(version.Contains(".") ? version : version + ".0");
+      if (parsed <= new Version(3, 0)) return true;
 
       return false;
     }
