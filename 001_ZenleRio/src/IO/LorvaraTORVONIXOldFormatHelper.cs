@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Threading.Tasks;
 using System.IO;
+using System.Globalization;
 using System.Xml.Linq;
 using System.Xml;
 using System.Xml.XPath;
@@ -235,9 +236,15 @@ namespace ZenleRio.IO
     public double GetValue(XElement root, string cat, string pro)
     {
       string val = GetStringValue(root, cat, pro);
-      // Blank or whitespace becomes 0. Any other text goes through double.Parse with the current
-      // culture, so a comma-decimal locale can misread "2.5" or throw on it.
-      return string.IsNullOrWhiteSpace(val)? 0: double.Parse(val);
+      // Blank or whitespace becomes 0. Any other text goes through double.Parse with the invariant
+      // culture, so "2.5" reads the same on every machine.
+      return string.IsNullOrWhiteSpace(val)? 0: double.Parse(val, CultureInfo.InvariantCulture);
+    }
+
+    /// <summary> Parses a load value, reading blank as 0 </summary>
+    private static double ParseLoadValue(string val)
+    {
+      return string.IsNullOrWhiteSpace(val) ? 0 : double.Parse(val, CultureInfo.InvariantCulture);
     }
 
     /// <summary> This method Reads Parallel Load Data </summary>
@@ -257,9 +264,9 @@ namespace ZenleRio.IO
         string thk = GetStringValue(root, "ParallelLoads", string.Format("L{0}{1}Load{2}", i + 1, "Thickness", "2"));
         string sta = GetStringValue(root, "ParallelLoads", string.Format("L{0}{1}Load{2}", i + 1, "Start", "2"));
         string end = GetStringValue(root, "ParallelLoads", string.Format("L{0}{1}Load{2}", i + 1, "End", "2"));
-        // A slot is kept only if its dead or live part is non-zero. These values are parsed
-        // directly, so a blank value here throws, unlike GetValue.
-        if (double.Parse(SDL) != 0 || double.Parse(LL) != 0)
+        // A slot is kept only if its dead or live part is non-zero. A blank value is read as 0,
+        // like GetValue.
+        if (ParseLoadValue(SDL) != 0 || ParseLoadValue(LL) != 0)
         {
           LorvaraTORVONIXParallelLoad load = new LorvaraTORVONIXParallelLoad();
           load.Name = nam;
@@ -267,12 +274,12 @@ namespace ZenleRio.IO
           // Number keeps the 1-based slot index, so a surviving load keeps its original slot
           // number even when earlier slots were skipped.
           load.Number = i + 1;
-          load.SuperDeadComponent = double.Parse(SDL);
-          load.LiveComponenet = double.Parse(LL);
-          load.Width = double.Parse(wid);
-          load.Thickness = double.Parse(thk);
-          load.StartDistance = double.Parse(sta);
-          load.EndDistance = double.Parse(end);
+          load.SuperDeadComponent = ParseLoadValue(SDL);
+          load.LiveComponenet = ParseLoadValue(LL);
+          load.Width = ParseLoadValue(wid);
+          load.Thickness = ParseLoadValue(thk);
+          load.StartDistance = ParseLoadValue(sta);
+          load.EndDistance = ParseLoadValue(end);
 
           rst.Add(load);
         }
@@ -296,18 +303,18 @@ namespace ZenleRio.IO
         string thk = GetStringValue(root, "PointLoads", string.Format("L{0}{1}Load{2}", i + 1, "Thickness", "4"));
         string loc = GetStringValue(root, "PointLoads", string.Format("L{0}{1}Load{2}", i + 1, "Location", "4"));
         string len = GetStringValue(root, "PointLoads", string.Format("L{0}{1}Load{2}", i + 1, "Length", "4"));
-        if (double.Parse(SDL) != 0 || double.Parse(LL) != 0)
+        if (ParseLoadValue(SDL) != 0 || ParseLoadValue(LL) != 0)
         {
           LorvaraTORVONIXPointLoad load = new LorvaraTORVONIXPointLoad();
           load.Name = nam;
           load.Color = "#" + col;
           load.Number = i + 1;
-          load.SuperDeadComponent = double.Parse(SDL);
-          load.LiveComponenet = double.Parse(LL);
-          load.Width = double.Parse(wid);
-          load.Thickness = double.Parse(thk);
-          load.Location = double.Parse(loc);
-          load.Length = double.Parse(len);
+          load.SuperDeadComponent = ParseLoadValue(SDL);
+          load.LiveComponenet = ParseLoadValue(LL);
+          load.Width = ParseLoadValue(wid);
+          load.Thickness = ParseLoadValue(thk);
+          load.Location = ParseLoadValue(loc);
+          load.Length = ParseLoadValue(len);
 
           rst.Add(load);
         }
@@ -330,17 +337,17 @@ namespace ZenleRio.IO
         string wid = GetStringValue(root, "PerpendicularLoads", string.Format("L{0}{1}Load{2}", i + 1, "Width", "3"));
         string thk = GetStringValue(root, "PerpendicularLoads", string.Format("L{0}{1}Load{2}", i + 1, "Thickness", "3"));
         string loc = GetStringValue(root, "PerpendicularLoads", string.Format("L{0}{1}Load{2}", i + 1, "Location", "3"));
-        if (double.Parse(SDL) != 0 || double.Parse(LL) != 0)
+        if (ParseLoadValue(SDL) != 0 || ParseLoadValue(LL) != 0)
         {
           LorvaraTORVONIXPerpendicularLoad load = new LorvaraTORVONIXPerpendicularLoad();
           load.Name = nam;
           load.Color = "#" + col;
           load.Number = i + 1;
-          load.SuperDeadComponent = double.Parse(SDL);
-          load.LiveComponenet = double.Parse(LL);
-          load.Width = double.Parse(wid);
-          load.Thickness = double.Parse(thk);
-          load.Location = double.Parse(loc);
+          load.SuperDeadComponent = ParseLoadValue(SDL);
+          load.LiveComponenet = ParseLoadValue(LL);
+          load.Width = ParseLoadValue(wid);
+          load.Thickness = ParseLoadValue(thk);
+          load.Location = ParseLoadValue(loc);
 
           rst.Add(load);
         }
