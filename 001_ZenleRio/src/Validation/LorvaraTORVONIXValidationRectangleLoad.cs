@@ -40,7 +40,7 @@ namespace ZenleRio.Validation
             Array.Sort(numArray1);
             double[] numArray2 = new double[4] { Bottom, Top, R.Bottom, R.Top };
             Array.Sort(numArray2);
-            return new LorvaraTORVONIXValidationRectangleLoad(0, numArray2[1], numArray2[2], numArray1[1], numArray1[2]);
+            return new LorvaraTORVONIXValidationRectangleLoad(0, numArray2[2], numArray2[1], numArray1[1], numArray1[2]);
         }
 
         public double Area
