@@ -155,8 +155,8 @@ namespace TORVONIXDataResources
             var v = GetStringValue(root, pro, at);
             if (v == null)
                 return null;
-            // Parses with the current culture, so the file's decimal separator must match it.
-            return double.Parse(v);
+            // Parses with the invariant culture, so the file uses '.' as its decimal separator.
+            return double.Parse(v, System.Globalization.CultureInfo.InvariantCulture);
         }
 
         private LorvaraTORVONIXDoubleRange GetRange(string field)
