@@ -5,6 +5,7 @@ using System.Reflection;
 using TORVONIXShared.DataStructure;
 using System.IO;
 using System.Xml.Linq;
+using System.Globalization;
 using System.Drawing;
 using TORVONIXShared;
 
@@ -547,8 +548,8 @@ namespace TORVONIXDataResources
             foreach (var x in XDocument.Load(LorvaraTORVONIXSharedFun.GetResourceStream(torvonixFibreTypeFile)).Descendants("FibreType"))
             {
                 res.Add(new LorvaraTORVONIXFibreType(int.Parse(x.Attribute("ID").Value), x.Attribute("FibreTypeName").Value,
-                    double.Parse(x.Attribute("c1").Value), double.Parse(x.Attribute("g1").Value), double.Parse(x.Attribute("m1").Value),
-                    double.Parse(x.Attribute("c4").Value), double.Parse(x.Attribute("g4").Value), double.Parse(x.Attribute("m4").Value),
+                    double.Parse(x.Attribute("c1").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("g1").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("m1").Value, CultureInfo.InvariantCulture),
+                    double.Parse(x.Attribute("c4").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("g4").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("m4").Value, CultureInfo.InvariantCulture),
                     x.Attribute("AssociatedSynFibreName").Value, x.Attribute("AssociatedSynFibreDosage").Value));
             }
             return m_FibreTypes = res;
@@ -574,10 +575,10 @@ namespace TORVONIXDataResources
                 var vs = d.FireData.Split(',');
                 for (int j = 0, to = vs.Length; j < to; j++)
                 {
-                    // float.Parse uses the current culture, so a decimal point in the data depends
-                    // on the machine's number format. Empty entries, such as one left by a
+                    // float.Parse uses the invariant culture, so a decimal point in the data is read
+                    // the same on every machine. Empty entries, such as one left by a
                     // trailing comma, throw here.
-                    res.Add(float.Parse(vs[j]));
+                    res.Add(float.Parse(vs[j], CultureInfo.InvariantCulture));
                 }
             }
 
@@ -643,14 +644,14 @@ namespace TORVONIXDataResources
                 // Fields that this BS5950 row does not carry are passed as zero: the TauuRd slot
                 // and the six trailing Eurocode-only values. Every attribute that is read must be
                 // present and parse, or loading throws and no profiles load at all.
-                LorvaraTORVONIXProfileInstance newProfile = new LorvaraTORVONIXProfileInstance(LorvaraTORVONIXDesignCode.BS5950, x.Attribute("Name").Value, x.Attribute("Grade").Value, double.Parse(x.Attribute("Thk").Value),
-                                                                                 double.Parse(x.Attribute("deck_h").Value), double.Parse(x.Attribute("deck_wtr").Value), double.Parse(x.Attribute("deck_wcr").Value), double.Parse(x.Attribute("deck_st").Value),
-                                                                                 double.Parse(x.Attribute("deck_tn").Value), double.Parse(x.Attribute("deck_t").Value), double.Parse(x.Attribute("deck_ap").Value), double.Parse(x.Attribute("deck_wt").Value),
-                                                                                 double.Parse(x.Attribute("deck_yp").Value), double.Parse(x.Attribute("deck_Ix").Value), double.Parse(x.Attribute("deck_Ixh").Value), double.Parse(x.Attribute("deck_MrP").Value),
-                                                                                 double.Parse(x.Attribute("deck_MrN").Value), double.Parse(x.Attribute("deck_Mr").Value), double.Parse(x.Attribute("deck_Kr").Value), 0.0,
-                                                                                 double.Parse(x.Attribute("pdlim").Value), double.Parse(x.Attribute("deck_Pw").Value), double.Parse(x.Attribute("deck_WCC").Value), bool.Parse(x.Attribute("iem_flag").Value),
-                                                                                 double.Parse(x.Attribute("deck_EIhog_k").Value), double.Parse(x.Attribute("deck_EIhog_m").Value), int.Parse(x.Attribute("typeofdeck").Value), double.Parse(x.Attribute("fire_prdmax").Value),
-                                                                                 double.Parse(x.Attribute("deck_FibreDataRefYield").Value), double.Parse(x.Attribute("deck_py").Value), double.Parse(x.Attribute("Vdove").Value), 0, 0, 0, 0, 0, 0);
+                LorvaraTORVONIXProfileInstance newProfile = new LorvaraTORVONIXProfileInstance(LorvaraTORVONIXDesignCode.BS5950, x.Attribute("Name").Value, x.Attribute("Grade").Value, double.Parse(x.Attribute("Thk").Value, CultureInfo.InvariantCulture),
+                                                                                 double.Parse(x.Attribute("deck_h").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_wtr").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_wcr").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_st").Value, CultureInfo.InvariantCulture),
+                                                                                 double.Parse(x.Attribute("deck_tn").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_t").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_ap").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_wt").Value, CultureInfo.InvariantCulture),
+                                                                                 double.Parse(x.Attribute("deck_yp").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_Ix").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_Ixh").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_MrP").Value, CultureInfo.InvariantCulture),
+                                                                                 double.Parse(x.Attribute("deck_MrN").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_Mr").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_Kr").Value, CultureInfo.InvariantCulture), 0.0,
+                                                                                 double.Parse(x.Attribute("pdlim").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_Pw").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_WCC").Value, CultureInfo.InvariantCulture), bool.Parse(x.Attribute("iem_flag").Value),
+                                                                                 double.Parse(x.Attribute("deck_EIhog_k").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_EIhog_m").Value, CultureInfo.InvariantCulture), int.Parse(x.Attribute("typeofdeck").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("fire_prdmax").Value, CultureInfo.InvariantCulture),
+                                                                                 double.Parse(x.Attribute("deck_FibreDataRefYield").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_py").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("Vdove").Value, CultureInfo.InvariantCulture), 0, 0, 0, 0, 0, 0);
                 res.Add(newProfile);
             }
             #endregion
@@ -661,15 +662,15 @@ namespace TORVONIXDataResources
                 // FibreDataRefYield slots, and they add the radius, MfRd, MplRd, PNA, Ape and
                 // webcrushUF values. Argument order must match the constructor exactly, because
                 // most of these values are doubles and a swap would still compile.
-                LorvaraTORVONIXProfileInstance newProfile = new LorvaraTORVONIXProfileInstance(LorvaraTORVONIXDesignCode.Eurocode, x.Attribute("Name").Value, x.Attribute("Grade").Value, double.Parse(x.Attribute("Thk").Value),
-                                                                                 double.Parse(x.Attribute("deck_h").Value), double.Parse(x.Attribute("deck_wtr").Value), double.Parse(x.Attribute("deck_wcr").Value),
-                                                                                 double.Parse(x.Attribute("deck_st").Value), double.Parse(x.Attribute("deck_tn").Value), double.Parse(x.Attribute("deck_t").Value), double.Parse(x.Attribute("deck_ap").Value),
-                                                                                 double.Parse(x.Attribute("deck_wt").Value), double.Parse(x.Attribute("deck_yp").Value), double.Parse(x.Attribute("deck_Ix").Value), double.Parse(x.Attribute("deck_Ixh").Value),
-                                                                                 double.Parse(x.Attribute("deck_MrP").Value), double.Parse(x.Attribute("deck_MrN").Value), double.Parse(x.Attribute("deck_Mr").Value), double.Parse(x.Attribute("deck_Kr").Value),
-                                                                                 double.Parse(x.Attribute("deck_TauuRd").Value), double.Parse(x.Attribute("pdlim").Value), double.Parse(x.Attribute("deck_Pw").Value), double.Parse(x.Attribute("deck_WCC").Value),
-                                                                                 false, double.Parse(x.Attribute("deck_EIhog_k").Value), double.Parse(x.Attribute("deck_EIhog_m").Value), int.Parse(x.Attribute("typeofdeck").Value), 0,
-                                                                                 0.0, double.Parse(x.Attribute("deck_py").Value), double.Parse(x.Attribute("Vdove").Value), double.Parse(x.Attribute("deck_radius").Value), double.Parse(x.Attribute("deck_MfRd").Value),
-                                                                                 double.Parse(x.Attribute("deck_MplRd").Value), double.Parse(x.Attribute("deck_PNA").Value), double.Parse(x.Attribute("deck_Ape").Value), double.Parse(x.Attribute("webcrushUF").Value));
+                LorvaraTORVONIXProfileInstance newProfile = new LorvaraTORVONIXProfileInstance(LorvaraTORVONIXDesignCode.Eurocode, x.Attribute("Name").Value, x.Attribute("Grade").Value, double.Parse(x.Attribute("Thk").Value, CultureInfo.InvariantCulture),
+                                                                                 double.Parse(x.Attribute("deck_h").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_wtr").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_wcr").Value, CultureInfo.InvariantCulture),
+                                                                                 double.Parse(x.Attribute("deck_st").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_tn").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_t").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_ap").Value, CultureInfo.InvariantCulture),
+                                                                                 double.Parse(x.Attribute("deck_wt").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_yp").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_Ix").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_Ixh").Value, CultureInfo.InvariantCulture),
+                                                                                 double.Parse(x.Attribute("deck_MrP").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_MrN").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_Mr").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_Kr").Value, CultureInfo.InvariantCulture),
+                                                                                 double.Parse(x.Attribute("deck_TauuRd").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("pdlim").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_Pw").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_WCC").Value, CultureInfo.InvariantCulture),
+                                                                                 false, double.Parse(x.Attribute("deck_EIhog_k").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_EIhog_m").Value, CultureInfo.InvariantCulture), int.Parse(x.Attribute("typeofdeck").Value, CultureInfo.InvariantCulture), 0,
+                                                                                 0.0, double.Parse(x.Attribute("deck_py").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("Vdove").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_radius").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_MfRd").Value, CultureInfo.InvariantCulture),
+                                                                                 double.Parse(x.Attribute("deck_MplRd").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_PNA").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("deck_Ape").Value, CultureInfo.InvariantCulture), double.Parse(x.Attribute("webcrushUF").Value, CultureInfo.InvariantCulture));
                 res.Add(newProfile);
             }
             #endregion
