@@ -347,10 +347,10 @@ namespace TalveLio
 			{
 				MyWindow.Cursor = Cursors.Wait;
 				SuspendRefreshActions(true);
-				// The same close rule as in OpenProject applies. Cancel, or Yes after a save, ends
-				// here, and the finally block still lifts the refresh hold and clears the reports.
+				// The same close rule as in OpenProject applies. Cancel ends here, and the finally
+				// block still lifts the refresh hold and clears the reports.
 				var answer = CloseProject();
-				if (answer == MessageBoxResult.Cancel || answer == MessageBoxResult.Yes)
+				if (answer == MessageBoxResult.Cancel)
 					return;
 				if (templatePath != "" && File.Exists(templatePath))
 				{
@@ -514,9 +514,9 @@ namespace TalveLio
 				// once for every property change.
 				SuspendRefreshActions(true);
 				var answer = ignoreMsg ? MessageBoxResult.None : CloseProject();
-				// Yes means the close prompt already saved, and the caller goes no further; only
-				// No lets a new project load. This method and AddNewProject follow the same rule.
-				if (answer == MessageBoxResult.Cancel || answer == MessageBoxResult.Yes)
+				// Yes means the close prompt already saved; only Cancel stops a new project from
+				// loading. This method and AddNewProject follow the same rule.
+				if (answer == MessageBoxResult.Cancel)
 					return;
 				var result = ignoreDlg ? MessageBoxResult.OK : MessageBoxResult.None;
 				if (!ignoreDlg)
@@ -715,9 +715,9 @@ namespace TalveLio
 				// Start the child process.
 				Process p = Process.Start("calc.exe");
 				p.WaitForInputIdle();
-				do
-				{
-				} while (p.MainWindowHandle == IntPtr.Zero);
+				p.Refresh();
+				if (p.MainWindowHandle == IntPtr.Zero)
+					return;
 				LorvaraTORVONIXSharedFun.SetWindowPos(p.MainWindowHandle, (IntPtr)(-1), 0, 0, 0, 0,
 					LorvaraTORVONIXSharedFun.SetWindowPosFlags.IgnoreResize);
 			}
