@@ -6,6 +6,7 @@ using System;
 using System.ComponentModel;
 using System.Drawing;
 using System.Drawing.Drawing2D;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
@@ -495,11 +496,11 @@ namespace BrisaTro
                     // Records are comma separated, as Line,x1,y1,x2,y2 or
                     // Arc,x,y,size,startAngle,sweepAngle. Field 3 is used for both arc width and
                     // height, so every arc is circular. Any other record kind is skipped, and
-                    // numbers are parsed with the current culture.
+                    // numbers are parsed with the invariant culture.
                     if (trimData[0] == "Line")
                     {
                         GraphicsPath path1 = new GraphicsPath();
-                        path1.AddLine(float.Parse(trimData[1]), float.Parse(trimData[2]), float.Parse(trimData[3]), float.Parse(trimData[4]));
+                        path1.AddLine(float.Parse(trimData[1], CultureInfo.InvariantCulture), float.Parse(trimData[2], CultureInfo.InvariantCulture), float.Parse(trimData[3], CultureInfo.InvariantCulture), float.Parse(trimData[4], CultureInfo.InvariantCulture));
                         // Passing false keeps each segment as its own figure rather than joining
                         // it to the previous end point.
                         path.AddPath(path1, false);
@@ -508,8 +509,8 @@ namespace BrisaTro
                     if (trimData[0] == "Arc")
                     {
                         GraphicsPath path1 = new GraphicsPath();
-                        path1.AddArc(float.Parse(trimData[1]), float.Parse(trimData[2]), float.Parse(trimData[3]), float.Parse(trimData[3]),
-                            float.Parse(trimData[4]), float.Parse(trimData[5]));
+                        path1.AddArc(float.Parse(trimData[1], CultureInfo.InvariantCulture), float.Parse(trimData[2], CultureInfo.InvariantCulture), float.Parse(trimData[3], CultureInfo.InvariantCulture), float.Parse(trimData[3], CultureInfo.InvariantCulture),
+                            float.Parse(trimData[4], CultureInfo.InvariantCulture), float.Parse(trimData[5], CultureInfo.InvariantCulture));
                         path.AddPath(path1, false);
                     }
                 }
