@@ -159,8 +159,8 @@ namespace TORVONIXReportGenerator.Builders.EC
                 table.AddRow("At the critical concentrated load: ");
                 table.AddRow("Area of perimeter of concentrated load ", Frm(g.punch_ShearA_conc, "mm²"));
                 table.AddRow("Area of control perimeter ", Frm(g.punch_ShearA_control, "mm²"));
-                // The printed resistance is the greater of the two punching stresses.
-                table.AddRow("Punching shear resistance ", Frm(Math.Max(g.punch_nu_Rdmax, g.punch_nu_Rdc), "N/mm²"));
+                // The printed resistance is the stress of the perimeter that governs the resistance.
+                table.AddRow("Punching shear resistance ", Frm(g.punch_nu_Rdc * g.punch_ShearA_control <= g.punch_nu_Rdmax * g.punch_ShearA_conc ? g.punch_nu_Rdc : g.punch_nu_Rdmax, "N/mm²"));
                 table.AddRow("Punching load ", Frm(g.punch_punchVMax, "kN"));
                 table.AddRow("Applied punching shear resistance ", Frm(g.punch_punchVdes, "kN"));
                 table.AddRow("UNITY FACTOR", eq + LorvaraReportHelper.UFLimitFormat(g.SlabShearPunchUF), LorvaraReportHelper.Passed(g.SlabShearPunchUF));
