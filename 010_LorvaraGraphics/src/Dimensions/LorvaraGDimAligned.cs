@@ -20,10 +20,10 @@ namespace Lorvara.Graphics.Dimensions
             // stored point moves onto the perpendicular.
             RemoveAllChildren();
 
-            // Only the direction matters here. The length 100 only sets a helper line
-            // perpendicular to the measured segment for the projection below.
-            Vector3 DimPosition = Vector3.SetPolar(100, m_edata.ExtensionPoint1.
-                               AngleTo(m_edata.ExtensionPoint2) + Math.PI / 2);
+            // The helper line runs perpendicular to the measured segment, on both sides of it,
+            // and is long enough to contain the projection of the definition point.
+            Vector3 DimPosition = Vector3.SetPolar(100 + m_edata.ExtensionPoint2.Distance(m_Data.DefinitionPoint),
+                               m_edata.ExtensionPoint1.AngleTo(m_edata.ExtensionPoint2) + Math.PI / 2);
 
 
             GLine InvLine = GLine.CreateLine();
@@ -31,7 +31,7 @@ namespace Lorvara.Graphics.Dimensions
             // and before it is queried, then removed. Its world conversion relies on being
             // attached.
             AddChild(InvLine);
-            InvLine.SetStartPoint(m_edata.ExtensionPoint2, GCoordinateSystem.GWorld);
+            InvLine.SetStartPoint(m_edata.ExtensionPoint2 + DimPosition * -1, GCoordinateSystem.GWorld);
             InvLine.SetEndPoint(m_edata.ExtensionPoint2 + DimPosition, GCoordinateSystem.GWorld);
 
             m_Data.DefinitionPoint = InvLine.GetNearestPointOnEntity(m_Data.DefinitionPoint,
