@@ -124,6 +124,22 @@ namespace Lorvara.Graphics.Dimensions
             // The sweep is taken as an absolute value, so the arc always runs forward from
             // startAngle whichever way the two end vectors turn.
             double sweepAngle = Math.Abs(Vector3.Angle(Arc1 - intPoint, Arc12 - intPoint));
+            // When the second end lies clockwise from the first, the ends are exchanged so the
+            // arc runs counter-clockwise from startAngle.
+            double ccwAngle = endAngle - startAngle;
+            if (ccwAngle < 0)
+            {
+                ccwAngle += 2 * Math.PI;
+            }
+            if (ccwAngle > Math.PI)
+            {
+                Vector3 tmpArc = Arc1;
+                Arc1 = Arc12;
+                Arc12 = tmpArc;
+                double tmpAngle = startAngle;
+                startAngle = endAngle;
+                endAngle = tmpAngle;
+            }
             GArc arc = new GArc(topLeft.X, topLeft.Y, width, height,
                 startAngle * (180 / Math.PI), sweepAngle * (180 / Math.PI), false);
             AddChild(arc);
