@@ -34,9 +34,9 @@ namespace Lorvara.Graphics.Dimensions
     {
       base.ReDraw();
       Vector3[] points = GetPoints(GCoordinateSystem.View);
-      // The arrow is placed only when there are at least three points. A two-point leader shows no
+      // The arrow is placed only when there are at least two points. A leader with fewer points shows no
       // arrow.
-      if (points.Length > 2)
+      if (points.Length >= 2)
       {
         Vector3 p1 = points[0];
         Vector3 p2 = points[1];
