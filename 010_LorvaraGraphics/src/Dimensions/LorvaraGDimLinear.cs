@@ -74,7 +74,8 @@ namespace Lorvara.Graphics.Dimensions
         {
             get
             {
-                return m_edata.ExtensionPoint1.Distance(m_edata.ExtensionPoint2);
+                return Math.Abs(m_edata.ExtensionPoint1.Distance(m_edata.ExtensionPoint2) *
+                                Math.Cos(m_edata.ExtensionPoint1.AngleTo(m_edata.ExtensionPoint2) - m_edata.Angle));
             }
         }
 
@@ -149,13 +150,13 @@ namespace Lorvara.Graphics.Dimensions
             }
             GLine LineDim1 = GLine.CreateLine();
             AddChild(LineDim1);
-            LineDim1.SetStartPoint(m_edata.ExtensionPoint1 + V2, GCoordinateSystem.GWorld);
-            LineDim1.SetEndPoint(extPoint1 + V1, GCoordinateSystem.GWorld);
+            LineDim1.SetStartPoint(m_edata.ExtensionPoint1 + V2, GCoordinateSystem.GCADOrigin);
+            LineDim1.SetEndPoint(extPoint1 + V1, GCoordinateSystem.GCADOrigin);
 
             LineDim1 = GLine.CreateLine();
             AddChild(LineDim1);
-            LineDim1.SetStartPoint(m_edata.ExtensionPoint2 + V2r, GCoordinateSystem.GWorld);
-            LineDim1.SetEndPoint(extPoint2 + V1r, GCoordinateSystem.GWorld);
+            LineDim1.SetStartPoint(m_edata.ExtensionPoint2 + V2r, GCoordinateSystem.GCADOrigin);
+            LineDim1.SetEndPoint(extPoint2 + V1r, GCoordinateSystem.GCADOrigin);
 
             Pen = Pen;
         }
