@@ -3,6 +3,7 @@ using PRISAVIA;
 using MB.Tools;
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
 using TORVONIXDataModel;
 using TORVONIXAnalysisOutput;
@@ -172,10 +173,10 @@ namespace ZenleRio
                         continue;
                     int int32_1 = Convert.ToInt32(strArray[1]);
                     int int32_2 = Convert.ToInt32(strArray[2]);
-                    float single1 = Convert.ToSingle(strArray[3]);
+                    float single1 = Convert.ToSingle(strArray[3], CultureInfo.InvariantCulture);
                     string str2 = strArray[4];
-                    float single2 = Convert.ToSingle(strArray[5]);
-                    float single3 = Convert.ToSingle(strArray[6]);
+                    float single2 = Convert.ToSingle(strArray[5], CultureInfo.InvariantCulture);
+                    float single3 = Convert.ToSingle(strArray[6], CultureInfo.InvariantCulture);
                     modGLB.Fire.Cur_deck = strA;
                     modGLB.Fire.Cur_Sthk = int32_1;
                     modGLB.Fire.Cur_FR = int32_2;
@@ -194,11 +195,11 @@ namespace ZenleRio
                     string[] strArray = readLine.Split(',');
                     if (strArray.Length == 5)
                     {
-                        float single1_1 = Convert.ToSingle(strArray[0]);
-                        float single1_2 = Convert.ToSingle(strArray[1]);
-                        float single1_3 = Convert.ToSingle(strArray[2]);
-                        float single1_4 = Convert.ToSingle(strArray[3]);
-                        float single = Convert.ToSingle(strArray[4]);
+                        float single1_1 = Convert.ToSingle(strArray[0], CultureInfo.InvariantCulture);
+                        float single1_2 = Convert.ToSingle(strArray[1], CultureInfo.InvariantCulture);
+                        float single1_3 = Convert.ToSingle(strArray[2], CultureInfo.InvariantCulture);
+                        float single1_4 = Convert.ToSingle(strArray[3], CultureInfo.InvariantCulture);
+                        float single = Convert.ToSingle(strArray[4], CultureInfo.InvariantCulture);
                         _prisavia.addFireFibreData(single1_1, single1_2, single1_3, single1_4, single);
                     }
                     else if (strArray.Length == 7)
