@@ -1,8 +1,10 @@
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
+using System.Globalization;
 using System.IO;
 using System.Linq;
+using System.Threading;
 using System.Xml.Linq;
 using TORVONIXDataModel;
 using TORVONIXDataResources;
@@ -79,7 +81,11 @@ namespace TORVONIX.Tests
             pc.SaveProject(path);
             Assert.False(pc.HasProjectDataChanged);
             var opened = new LorvaraTORVONIXProjectController(null, null);
-            opened.OpenProject(path, false);
+            // opened where the decimal separator is a comma
+            CultureInfo culture = Thread.CurrentThread.CurrentCulture;
+            Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
+            try { opened.OpenProject(path, false); }
+            finally { Thread.CurrentThread.CurrentCulture = culture; }
             File.Delete(path);
 
             Assert.Equal(Xml(pc.Project), Xml(opened.Project));
@@ -186,6 +192,7 @@ namespace TORVONIX.Tests
                 { "ConcreteGrade", "C30" }, { "SlabDepth", "130" }, { "ReinforcementType", "1" }, { "MeshType", "A142" },
                 { "MeshCover", "30" }, { "MeshStress", "460" }, { "MeshLayer", "1" }, { "FireResistPeriod", "60" },
                 { "L1DeadLoad2", "1.5" }, { "L1WidthLoad2", "0.5" }, { "L1EndLoad2", "1" },
+                { "L2DeadLoad2", "" },   // an unused slot may hold a blank value
             });
             var pc = new LorvaraTORVONIXProjectController(null, null);
             pc.OpenProject(path, false);

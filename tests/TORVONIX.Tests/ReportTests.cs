@@ -28,6 +28,12 @@ namespace TORVONIX.Tests
             ec.CreateNewProject();
             ec.DesignCode = LorvaraTORVONIXDesignCode.Eurocode;
             ec.ReinforcementType = LorvaraTORVONIXReinforcementType.Mesh;
+            ec.ApplyAddLoading = true;
+            ec.PointLoadCount = 1;
+            LorvaraTORVONIXPointLoad point = ec.ActiveModel.AdditionalPointLoads[0];
+            point.LiveComponenet = 10;
+            point.Width = point.Length = 100;
+            point.Location = 1500;
             ec.AnalyseActiveModel();
             return new LorvaraTORVONIXReportGenerator(localReport)
             {
@@ -59,6 +65,9 @@ namespace TORVONIX.Tests
             Assert.Contains(LorvaraTORVONIXDesignCode.BS5950.Label, cells);
             Assert.Contains(LorvaraTORVONIXDesignCode.Eurocode.Label, cells);
             Assert.Contains("2.40 kN/m²", cells);   // wet concrete weight, two decimals
+            // the punching resistance printed is that of the control perimeter, which governs
+            int punching = System.Array.IndexOf(cells, "Punching shear resistance ");
+            Assert.Equal(LorvaraReportHelper.FM(gen.ReportedModels[2].GetAnalysisOutput().punch_nu_Rdc) + " N/mm²", cells[punching + 1]);
         }
 
         [Fact]
