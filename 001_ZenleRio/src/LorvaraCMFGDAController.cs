@@ -148,14 +148,14 @@ namespace ZenleRio
             }
             // Slab types other than 0 or 1 leave the concrete label empty, so no header row
             // matches on concrete type.
-            string str = "";
+            string concrete = "";
             if (_prisavia.slab_type == 0.0f)
-                str = "NW";
+                concrete = "NW";
             else if (_prisavia.slab_type == 1f)
-                str = "LW";
+                concrete = "LW";
             // Rounds slab depth down to a multiple of 10, e.g. 145 becomes 140, to match the
             // table's slab thickness column.
-            int num = (int)(_prisavia.slab_h / 10f) * 10;
+            int slabDepth = (int)(_prisavia.slab_h / 10f) * 10;
             Stream fibreStream = ResourceManager.GetFibreStream(profileName, FibreDosage);
             using (StreamReader streamReader = new StreamReader(fibreStream))
             {
@@ -164,45 +164,32 @@ namespace ZenleRio
                 // even when none matches.
                 while (streamReader.Peek() >= 0)
                 {
-                    string readLine = streamReader.ReadLine();
-                    string[] strArray = readLine.Split(',');
-                    if (strArray.Length != 7)
+                    string[] fields = streamReader.ReadLine().Split(',');
+                    if (fields.Length != 7)
                         continue;
-                    string strA = strArray[0];
-                    if (strA.ToLower().Replace(" ", "") != LorvaraTORVONIXResHelper.GetTrimmedProfile(profileName).ToLower())
+                    if (fields[0].ToLower().Replace(" ", "") != LorvaraTORVONIXResHelper.GetTrimmedProfile(profileName).ToLower())
                         continue;
-                    int int32_1 = Convert.ToInt32(strArray[1]);
-                    int int32_2 = Convert.ToInt32(strArray[2]);
-                    float single1 = Convert.ToSingle(strArray[3], CultureInfo.InvariantCulture);
-                    string str2 = strArray[4];
-                    float single2 = Convert.ToSingle(strArray[5], CultureInfo.InvariantCulture);
-                    float single3 = Convert.ToSingle(strArray[6], CultureInfo.InvariantCulture);
-                    modGLB.Fire.Cur_deck = strA;
-                    modGLB.Fire.Cur_Sthk = int32_1;
-                    modGLB.Fire.Cur_FR = int32_2;
-                    modGLB.Fire.Cur_td = single1;
-                    modGLB.Fire.Cur_conc = str2;
-                    modGLB.Fire.Cur_Fdos = single2;
-                    modGLB.Fire.Cur_dgrade = single3;
-                    if ((modGLB.Fire.Cur_FR == (double)_prisavia.fire_prd && modGLB.Fire.Cur_conc == str && modGLB.Fire.Cur_td == (double)_prisavia.deck_tn) && modGLB.Fire.Cur_Sthk == num)
+                    modGLB.Fire.Cur_deck = fields[0];
+                    modGLB.Fire.Cur_Sthk = Convert.ToInt32(fields[1]);
+                    modGLB.Fire.Cur_FR = Convert.ToInt32(fields[2]);
+                    modGLB.Fire.Cur_td = Convert.ToSingle(fields[3], CultureInfo.InvariantCulture);
+                    modGLB.Fire.Cur_conc = fields[4];
+                    modGLB.Fire.Cur_Fdos = Convert.ToSingle(fields[5], CultureInfo.InvariantCulture);
+                    modGLB.Fire.Cur_dgrade = Convert.ToSingle(fields[6], CultureInfo.InvariantCulture);
+                    if ((modGLB.Fire.Cur_FR == _prisavia.fire_prd && modGLB.Fire.Cur_conc == concrete && modGLB.Fire.Cur_td == _prisavia.deck_tn) && modGLB.Fire.Cur_Sthk == slabDepth)
                         break;
                 }
                 // Reads the 5-field data rows that follow the header into the engine, stopping at
                 // the next 7-field header.
                 while (streamReader.Peek() >= 0)
                 {
-                    string readLine = streamReader.ReadLine();
-                    string[] strArray = readLine.Split(',');
-                    if (strArray.Length == 5)
+                    string[] fields = streamReader.ReadLine().Split(',');
+                    if (fields.Length == 5)
                     {
-                        float single1_1 = Convert.ToSingle(strArray[0], CultureInfo.InvariantCulture);
-                        float single1_2 = Convert.ToSingle(strArray[1], CultureInfo.InvariantCulture);
-                        float single1_3 = Convert.ToSingle(strArray[2], CultureInfo.InvariantCulture);
-                        float single1_4 = Convert.ToSingle(strArray[3], CultureInfo.InvariantCulture);
-                        float single = Convert.ToSingle(strArray[4], CultureInfo.InvariantCulture);
-                        _prisavia.addFireFibreData(single1_1, single1_2, single1_3, single1_4, single);
+                        _prisavia.addFireFibreData(Convert.ToSingle(fields[0], CultureInfo.InvariantCulture), Convert.ToSingle(fields[1], CultureInfo.InvariantCulture),
+                            Convert.ToSingle(fields[2], CultureInfo.InvariantCulture), Convert.ToSingle(fields[3], CultureInfo.InvariantCulture), Convert.ToSingle(fields[4], CultureInfo.InvariantCulture));
                     }
-                    else if (strArray.Length == 7)
+                    else if (fields.Length == 7)
                         break;
                 }
             }
