@@ -36,11 +36,11 @@ namespace ZenleRio.Validation
 
             // After sorting, the middle two values of each axis give the overlap, e.g. x ranges
             // 0–4 and 2–6 give 2–4.
-            double[] numArray1 = new double[4] { Left, Right, R.Left, R.Right };
-            Array.Sort(numArray1);
-            double[] numArray2 = new double[4] { Bottom, Top, R.Bottom, R.Top };
-            Array.Sort(numArray2);
-            return new LorvaraTORVONIXValidationRectangleLoad(0, numArray2[2], numArray2[1], numArray1[1], numArray1[2]);
+            double[] xs = new double[4] { Left, Right, R.Left, R.Right };
+            Array.Sort(xs);
+            double[] ys = new double[4] { Bottom, Top, R.Bottom, R.Top };
+            Array.Sort(ys);
+            return new LorvaraTORVONIXValidationRectangleLoad(0, ys[2], ys[1], xs[1], xs[2]);
         }
 
         public double Area

@@ -32,17 +32,17 @@ namespace TORVONIXReportGenerator.Builders
                     "Span Length:", $"{LorvaraReportHelper.FM(model.SpanData.SpanLength1)} m");
             }
 
-            string str1 = "";
-            string str2 = "";
+            string continuityLabel = "";
+            string continuity = "";
             // When slab continuity does not apply, the left cell pair is left blank so that
             // Support Width stays in the right-hand columns.
             if (model.IsSlabContinuityApplicable())
             {
-                str1 = "Concrete Slab Span Type";
-                str2 = model.SlabData.Continuity.Label;
+                continuityLabel = "Concrete Slab Span Type";
+                continuity = model.SlabData.Continuity.Label;
             }
 
-            table.AddRow(str1, str2, "Support Width", $"{model.SpanData.SupportWidth} mm");
+            table.AddRow(continuityLabel, continuity, "Support Width", $"{model.SpanData.SupportWidth} mm");
 
             if (model.IsDeckProppingWidthApplicable())
             {

@@ -32,17 +32,17 @@ namespace TORVONIXReportGenerator.Builders
             table.AddRow("Construction load", Frm(dg.lLoad_ilc),
                 "Finishes", Frm(dg.Finishes));
 
-            string str1 = "";
-            string str2 = "";
+            string patchLabel = "";
+            string patch = "";
             // The construction load patch row is labelled only under Eurocode, and blank cells
             // keep Partitions in the right-hand columns.
             if (model.DesignCode == LorvaraTORVONIXDesignCode.Eurocode)
             {
-                str1 = "Construction load patch";
-                str2 = Frm(dg.lLoad_ilc);
+                patchLabel = "Construction load patch";
+                patch = Frm(dg.lLoad_ilc);
             }
 
-            table.AddRow(str1, str2, "Partitions", Frm(dg.Partitions));
+            table.AddRow(patchLabel, patch, "Partitions", Frm(dg.Partitions));
 
             table.AddRow("", "", "Screed self weight", Frm(dg.Screeds));
 

@@ -89,11 +89,11 @@ namespace TORVONIXReportGenerator.Builders
             else return (!isPassed) ? ("FAIL") : ("PASS");
         }
 
-        private static void AddRow(LorvaraTORVONIXCommonTable tbl, string str1, string str2, TORVONIXAnalysisOutput.LorvaraTORVONIXUnityFactorOutput UF)
+        private static void AddRow(LorvaraTORVONIXCommonTable tbl, string checks, string stage, TORVONIXAnalysisOutput.LorvaraTORVONIXUnityFactorOutput UF)
         {
             // A stage that does not apply prints N/A and only three cells, with no unity factor.
-            if (UF.IsApplicable) tbl.AddRow(str1, str2, Passed(UF.Passed, UF.IsServCheck), "Max Unity Factor = " + TORVONIXShared.LorvaraTORVONIXSharedFun.UFFrmt(UF.Value));
-            else tbl.AddRow(str1, str2, "N/A");
+            if (UF.IsApplicable) tbl.AddRow(checks, stage, Passed(UF.Passed, UF.IsServCheck), "Max Unity Factor = " + TORVONIXShared.LorvaraTORVONIXSharedFun.UFFrmt(UF.Value));
+            else tbl.AddRow(checks, stage, "N/A");
         }
     }
 }

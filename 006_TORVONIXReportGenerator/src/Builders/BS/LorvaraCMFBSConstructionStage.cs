@@ -303,28 +303,28 @@ namespace TORVONIXReportGenerator.Builders.BS
             {
                 reportGenerator.AddText("*** Note: A " + $"{res.cs_pdist}" + "% redistribution of hogging moment is taken based on equilibrium of the continuous decking as the sagging moment does not exceed the design resistance");
             }
-            string str2 = "";
+            string interaction = "";
             if(res.spanType==res.stDOUBLEorCONTINUOUS && Math.Abs(res.span1-res.span2)>0.01)
             {
-                str2= string.Format("( {0} / {1} )^2 + ( {2} / {3} )^2",
+                interaction= string.Format("( {0} / {1} )^2 + ( {2} / {3} )^2",
                 LorvaraReportHelper.FM(res.cs_VaM), LorvaraReportHelper.FM(res.cs_Vr), LorvaraReportHelper.FM(res.cs_Man), LorvaraReportHelper.FM(res.cs_MrN));
             }
             else
             {
                 if (ileff == 2)
                 {
-                    str2 = string.Format("( {0} / {1} )^2 + ( {2} / {3} )^2",
+                    interaction = string.Format("( {0} / {1} )^2 + ( {2} / {3} )^2",
                     LorvaraReportHelper.FM(res.Va3), LorvaraReportHelper.FM(res.cs_Vr), LorvaraReportHelper.FM(res.cs_ManW), LorvaraReportHelper.FM(res.cs_MrN));
                 }
                 else
                 {
-                    str2 = string.Format("( {0} / {1} )^2 + ( {2} / {3} )^2",
+                    interaction = string.Format("( {0} / {1} )^2 + ( {2} / {3} )^2",
                       LorvaraReportHelper.FM(res.Va1), LorvaraReportHelper.FM(res.cs_Vr), LorvaraReportHelper.FM(res.cs_ManW), LorvaraReportHelper.FM(res.cs_MrN));
                 }
             }
             
             table = LorvaraReportHelper.AddThreeColTable(reportGenerator);
-            table.AddRow("UNITY FACTOR", eq + str2);
+            table.AddRow("UNITY FACTOR", eq + interaction);
             table.AddRow("", eq + LorvaraReportHelper.UFLimitFormat(res.MomentShearInteractionUF), LorvaraReportHelper.Passed(res.MomentShearInteractionUF));
 
             if (res.spanType == res.stDOUBLEorCONTINUOUS && Math.Abs(res.span1 - res.span2) > 0.01)
