@@ -93,7 +93,7 @@ Public Class FireTests
         e.slab_reinfType = 0
         e.mesh_type = "A142"
         e.slab_h = 140
-        Dim file As String = IO.Path.Combine(IO.Path.GetDirectoryName(New Uri(GetType(FireTests).Assembly.CodeBase).LocalPath), "../../../../../003_TORVONIXDataResources/src/Data/MetFloor60 (30kg).txt")
+        Dim file As String = IO.Path.Combine(IO.Path.GetDirectoryName(New Uri(GetType(FireTests).Assembly.CodeBase).LocalPath), "../../../../../TORVONIXDataResources/Data/MetFloor60 (30kg).txt")
         For Each row In IO.File.ReadAllLines(file).SkipWhile(Function(l) l <> "MetFloor60,140,60,0.9,NW,30,350").Skip(1).TakeWhile(Function(l) l.Split(","c).Length = 5)
             Dim v = row.Split(","c).Select(Function(x) Single.Parse(x, Globalization.CultureInfo.InvariantCulture)).ToArray()
             e.addFireFibreData(v(0), v(1), v(2), v(3), v(4))
