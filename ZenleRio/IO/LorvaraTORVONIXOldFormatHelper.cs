@@ -235,16 +235,15 @@ namespace ZenleRio.IO
     /// <summary> wrapper that double.parse GetStringValue(root, cat, pro )</summary>
     public double GetValue(XElement root, string cat, string pro)
     {
-      string val = GetStringValue(root, cat, pro);
+      return ParseValue(GetStringValue(root, cat, pro));
+    }
+
+    /// <summary> Parses a stored value, reading blank as 0 </summary>
+    private static double ParseValue(string val)
+    {
       // Blank or whitespace becomes 0. Any other text goes through double.Parse with the invariant
       // culture, so "2.5" reads the same on every machine.
       return string.IsNullOrWhiteSpace(val)? 0: double.Parse(val, CultureInfo.InvariantCulture);
-    }
-
-    /// <summary> Parses a load value, reading blank as 0 </summary>
-    private static double ParseLoadValue(string val)
-    {
-      return string.IsNullOrWhiteSpace(val) ? 0 : double.Parse(val, CultureInfo.InvariantCulture);
     }
 
     /// <summary> This method Reads Parallel Load Data </summary>
@@ -266,7 +265,7 @@ namespace ZenleRio.IO
         string end = GetStringValue(root, "ParallelLoads", string.Format("L{0}{1}Load{2}", i + 1, "End", "2"));
         // A slot is kept only if its dead or live part is non-zero. A blank value is read as 0,
         // like GetValue.
-        if (ParseLoadValue(SDL) != 0 || ParseLoadValue(LL) != 0)
+        if (ParseValue(SDL) != 0 || ParseValue(LL) != 0)
         {
           LorvaraTORVONIXParallelLoad load = new LorvaraTORVONIXParallelLoad();
           load.Name = nam;
@@ -274,12 +273,12 @@ namespace ZenleRio.IO
           // Number keeps the 1-based slot index, so a surviving load keeps its original slot
           // number even when earlier slots were skipped.
           load.Number = i + 1;
-          load.SuperDeadComponent = ParseLoadValue(SDL);
-          load.LiveComponenet = ParseLoadValue(LL);
-          load.Width = ParseLoadValue(wid);
-          load.Thickness = ParseLoadValue(thk);
-          load.StartDistance = ParseLoadValue(sta);
-          load.EndDistance = ParseLoadValue(end);
+          load.SuperDeadComponent = ParseValue(SDL);
+          load.LiveComponenet = ParseValue(LL);
+          load.Width = ParseValue(wid);
+          load.Thickness = ParseValue(thk);
+          load.StartDistance = ParseValue(sta);
+          load.EndDistance = ParseValue(end);
 
           rst.Add(load);
         }
@@ -303,18 +302,18 @@ namespace ZenleRio.IO
         string thk = GetStringValue(root, "PointLoads", string.Format("L{0}{1}Load{2}", i + 1, "Thickness", "4"));
         string loc = GetStringValue(root, "PointLoads", string.Format("L{0}{1}Load{2}", i + 1, "Location", "4"));
         string len = GetStringValue(root, "PointLoads", string.Format("L{0}{1}Load{2}", i + 1, "Length", "4"));
-        if (ParseLoadValue(SDL) != 0 || ParseLoadValue(LL) != 0)
+        if (ParseValue(SDL) != 0 || ParseValue(LL) != 0)
         {
           LorvaraTORVONIXPointLoad load = new LorvaraTORVONIXPointLoad();
           load.Name = nam;
           load.Color = "#" + col;
           load.Number = i + 1;
-          load.SuperDeadComponent = ParseLoadValue(SDL);
-          load.LiveComponenet = ParseLoadValue(LL);
-          load.Width = ParseLoadValue(wid);
-          load.Thickness = ParseLoadValue(thk);
-          load.Location = ParseLoadValue(loc);
-          load.Length = ParseLoadValue(len);
+          load.SuperDeadComponent = ParseValue(SDL);
+          load.LiveComponenet = ParseValue(LL);
+          load.Width = ParseValue(wid);
+          load.Thickness = ParseValue(thk);
+          load.Location = ParseValue(loc);
+          load.Length = ParseValue(len);
 
           rst.Add(load);
         }
@@ -337,17 +336,17 @@ namespace ZenleRio.IO
         string wid = GetStringValue(root, "PerpendicularLoads", string.Format("L{0}{1}Load{2}", i + 1, "Width", "3"));
         string thk = GetStringValue(root, "PerpendicularLoads", string.Format("L{0}{1}Load{2}", i + 1, "Thickness", "3"));
         string loc = GetStringValue(root, "PerpendicularLoads", string.Format("L{0}{1}Load{2}", i + 1, "Location", "3"));
-        if (ParseLoadValue(SDL) != 0 || ParseLoadValue(LL) != 0)
+        if (ParseValue(SDL) != 0 || ParseValue(LL) != 0)
         {
           LorvaraTORVONIXPerpendicularLoad load = new LorvaraTORVONIXPerpendicularLoad();
           load.Name = nam;
           load.Color = "#" + col;
           load.Number = i + 1;
-          load.SuperDeadComponent = ParseLoadValue(SDL);
-          load.LiveComponenet = ParseLoadValue(LL);
-          load.Width = ParseLoadValue(wid);
-          load.Thickness = ParseLoadValue(thk);
-          load.Location = ParseLoadValue(loc);
+          load.SuperDeadComponent = ParseValue(SDL);
+          load.LiveComponenet = ParseValue(LL);
+          load.Width = ParseValue(wid);
+          load.Thickness = ParseValue(thk);
+          load.Location = ParseValue(loc);
 
           rst.Add(load);
         }
