@@ -1068,7 +1068,7 @@ Module modFIRE
 
         Dim meshstrength As Double = EuroBarStrength(theta_mesh)
         Dim profilestrength As Double = Double.NegativeInfinity
-        Dim barstrength_fac As Double = Double.NegativeInfinity
+        Dim barstrength_fac As Double = 0.0#
         If Bar.dia <> 0 Then barstrength_fac = EuroBarStrength(theta_bar)
         profilestrength = EuroProfileStrength(theta_deck)
 
@@ -1424,7 +1424,7 @@ Module modFIRE
         ElseIf mesh_area = 589.4! Then
             axis_mesh = cover + 11.25
         End If
-        axis_mesh = cover
+        If axis_mesh = 0 Then axis_mesh = cover
 
         Dim Bar_area As Single = bardia ^ 2 * 3.1415926 / 4    'main bar area (mm2)
         Dim def As Single
@@ -2351,8 +2351,8 @@ Module modFIRE
                 Fire.Ri(3) = (Sum_moment - (1 - ff1) * P_cen) / 1000
             Else
                 Sum_moment = SLW * Fire.FibreSpan / 2
-                Fire.Ri(1) = (ReactionA + Sum_moment - ff1 * P_cen) / 1000
-                Fire.Ri(3) = (ReactionB + Sum_moment - (1 - ff1) * P_cen) / 1000
+                Fire.Ri(1) = (ReactA_Tot + Sum_moment - ff1 * P_cen) / 1000
+                Fire.Ri(3) = (ReactB_Tot + Sum_moment - (1 - ff1) * P_cen) / 1000
             End If
 
             Max_App_Mom = 0

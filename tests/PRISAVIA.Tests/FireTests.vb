@@ -27,12 +27,13 @@ Public Class FireTests
 
     ''' <summary>
     ''' BS 5950 simple method (P056 mesh and deck, FireShallow): the 12 mm bar is not counted. At
-    ''' 500 °C the A193 mesh keeps 0.67 (64.66 kN/m) and the deck 0.12 of 350 (43.85 kN/m), so
-    ''' Msag = 64.66·(20 - 1.81) + 43.85·(130 - 1.81 - 27.98) = 5.571; the mesh over the support
+    ''' 500 °C the A193 mesh keeps 0.67 (64.66 kN/m) and the deck 0.12 of 350 (43.85 kN/m); the mesh
+    ''' axis is the 20 mm cover plus half the 7 mm wire, so
+    ''' Msag = 64.66·(23.5 - 1.81) + 43.85·(130 - 1.81 - 27.98) = 5.797; the mesh over the support
     ''' gives Mhog; an end span carries M0 with M0 - Mh/2 + Mh²/(16·M0) = Ms.
     ''' </summary>
     <Theory>
-    <InlineData(60.0F, 5.57089, 6.82658, 8.64735)>
+    <InlineData(60.0F, 5.79718, 6.60027, 8.78747)>
     Public Sub BS_mesh_slab_simple_method(ByVal prd As Single, ByVal msag As Double, ByVal mhog As Double, ByVal mr As Double)
         Dim e = NewSlab(0, prd)
         AddUniformFireTable(e)
@@ -58,6 +59,20 @@ Public Class FireTests
         Near(mhog, e.fire_Mhog)
         Near(mr, e.fire_Mr)
         CheckFireMoment(e, 0.5F)
+    End Sub
+
+    ''' <summary>
+    ''' Eurocode standard method with no bar in the ribs: the bar branch has no bar force, so the
+    ''' sagging resistance is 0 and the fire check fails.
+    ''' </summary>
+    <Fact>
+    Public Sub EC_standard_method_without_bar()
+        Dim e = NewSlab(1, 60)
+        e.fire_EuroMeth = 0
+        e.bar_dia = 0
+        Assert.True(e.analyse(), e.Error_Message)
+        Assert.Equal(0.0F, e.fire_Msag)
+        Assert.True(e.ufs_mm > 1, "fire unity factor " & e.ufs_mm)
     End Sub
 
     ''' <summary>
@@ -121,15 +136,15 @@ Public Class FireTests
         Assert.True(e.analyse(), e.Error_Message)
         Assert.False(e.Out_fibre)
         Near(12.5495, e.fire_Msag)
-        Near(5.07636, e.fire_Mhog)
-        Near(14.9801, e.fire_Mr)
+        Near(4.93366, e.fire_Mhog)
+        Near(14.9143, e.fire_Mr)
         Near(e.fire_Ma / e.fire_Mr, e.ufs_mm)
     End Sub
 
     ''' <summary>
     ''' Bar diameter to be calculated (1) under the fire engineering method: the smallest bar whose
-    ''' fire check passes. With A193 over the support the end span carries 6.09 kNm/m with a 6 mm
-    ''' bar and 8.67 kNm/m with an 8 mm bar, against a fire free moment of about 7.4 kNm/m.
+    ''' fire check passes. With A193 over the support the end span carries 6.00 kNm/m with a 6 mm
+    ''' bar and 8.58 kNm/m with an 8 mm bar, against a fire free moment of about 7.4 kNm/m.
     ''' </summary>
     <Fact>
     Public Sub BS_minimum_bar_for_fire()
@@ -142,7 +157,7 @@ Public Class FireTests
         Assert.True(e.analyse(), e.Error_Message)
         Assert.Equal("8", e.bar_CalculatedBar)
         Near(5.59723, e.fire_Msag)
-        Near(8.67475, e.fire_Mr)
+        Near(8.58003, e.fire_Mr)
         Near(e.fire_Ma / e.fire_Mr, e.ufs_mm)
     End Sub
 
