@@ -86,8 +86,8 @@ namespace Lorvara.Graphics
 					this.m_XLines[index].LableSide = this.m_LableSide;
 					++index;
 				}
-				for (int index1 = 0; index1 < this.m_YLines.Count; ++index1)
-					this.m_YLines[index1].LableSide = this.m_LableSide;
+				for (int yIndex = 0; yIndex < this.m_YLines.Count; ++yIndex)
+					this.m_YLines[yIndex].LableSide = this.m_LableSide;
 			}
 		}
 

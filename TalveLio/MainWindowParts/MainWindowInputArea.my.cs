@@ -54,13 +54,13 @@ namespace TalveLio.MainWindowParts
     {
       // Grid codes passed to the view model: 2 for line loads, 3 for per loads, 4 for point loads.
       // Code 1 goes with hiding the graph.
-      int num = 2;
+      int loadingType = 2;
       if (sender == gdAddPerLoadings)
-        num = 3;
+        loadingType = 3;
       if (sender == gdAddPointLoadings)
-        num = 4;
+        loadingType = 4;
 
-      ((WindowViewModelBase)DataContext).ShowAddLoadingGraph(true, num);
+      ((WindowViewModelBase)DataContext).ShowAddLoadingGraph(true, loadingType);
     }
 
     private void AddLoading_LostFocus(object sender, RoutedEventArgs e)

@@ -185,13 +185,13 @@ namespace TORVONIXReportGenerator.Builders.EC
             //bending and Web crushing
             reportGenerator.AddHeader2("Bending and Web Crushing (BS EN 1993-1-3 Clause 6.1.11)");
 
-            string text = "";
-            // The note text is kept in a variable so that the bending and shear block below can
+            string note = "";
+            // The note is kept in a variable so that the bending and shear block below can
             // repeat it. An empty string means no note was written.
             if (d != 1 && op.cs_pdist != 0)//if a redistribution of moment is done
             {
-                text = "*** Note: A " + LorvaraReportHelper.FM(op.cs_pdist) + "% redistribution of hogging moment is taken based on equilibrium of the continuous decking as the sagging moment does not exceed the design resistance";
-                reportGenerator.AddText(text);
+                note = "*** Note: A " + LorvaraReportHelper.FM(op.cs_pdist) + "% redistribution of hogging moment is taken based on equilibrium of the continuous decking as the sagging moment does not exceed the design resistance";
+                reportGenerator.AddText(note);
             }
             var table = LorvaraReportHelper.AddThreeColTable(reportGenerator);
             table.AddRow("Unity Factor is the worst case of");
@@ -236,9 +236,9 @@ namespace TORVONIXReportGenerator.Builders.EC
             }
             else
             {
-                if (!string.IsNullOrEmpty(text))
+                if (!string.IsNullOrEmpty(note))
                 {
-                    reportGenerator.AddText(text);
+                    reportGenerator.AddText(note);
                 }
                 // The table variable is reused. Each new table is added to the report before its
                 // rows are filled.
