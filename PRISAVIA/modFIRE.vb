@@ -1943,8 +1943,8 @@ Module modFIRE
             Else
                 ' With unequal spans the support goes in the segment that holds the end of span 1.
                 ' Example: Span1 = 3200 with FibreSpan 7000 gives Int(3200 / 142.86) + 1 = 23.
-                segS = Int(Fire.Span1 / (Fire.FibreSpan / 49)) + 1         'determine the support node
-                ms = (segS - 0.5) * (Fire.FibreSpan / 49)
+                segS = Int(Fire.Span1 / (Fire.FibreSpan / nseg)) + 1         'determine the support node
+                ms = (segS - 0.5) * (Fire.FibreSpan / nseg)
             End If
 
             'Initial sagging moment from SLW
@@ -2694,7 +2694,7 @@ Module modFIRE
 
         For seg = 25 To nseg Step 6
             j = j + 1
-            If seg = 49 Then
+            If seg = nseg Then
                 Fire.xi(j) = 0
                 Fire.Mi(j) = 0
                 Fire.di(j) = 0
