@@ -1423,8 +1423,9 @@ Module modFIRE
             axis_mesh = cover + 10.65
         ElseIf mesh_area = 589.4! Then
             axis_mesh = cover + 11.25
+        Else
+            axis_mesh = cover
         End If
-        If axis_mesh = 0 Then axis_mesh = cover
 
         Dim Bar_area As Single = bardia ^ 2 * 3.1415926 / 4    'main bar area (mm2)
         Dim def As Single
