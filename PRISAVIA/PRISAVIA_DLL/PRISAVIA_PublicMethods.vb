@@ -179,9 +179,7 @@ L0:     'error handler
         Dim tf1 As Single() = JsonDeserialize(Of Single())(tf)
         Dim load_start1 As Single() = JsonDeserialize(Of Single())(load_start)
         Dim load_end1 As Single() = JsonDeserialize(Of Single())(load_end)
-        ' JSON "[]" gives an empty list, which makes getParallelLoadMy skip column 13. A non-empty
-        ' list must already hold NUMALL + 1 entries, because entries are assigned by index and
-        ' never added.
+        ' JSON "[]" gives an empty list, which getParallelLoadMy fills with column 13 from index 1.
         Dim WidthLimitSlabEdge1 As List(Of Single) = JsonDeserialize(Of List(Of Single))(WidthLimitSlabEdge)
 
         If WidthLimitSlabEdge1.Count = 0 Then
@@ -310,9 +308,10 @@ L0:     'error handler
             load_start(i) = lLoad.all(i, 4)
             load_end(i) = lLoad.all(i, 5)
             load_type(i) = lLoad.ALLt(i)
-            ' A Nothing or empty list skips the width column entirely. Otherwise the list must
-            ' already have an entry at index i.
-            If Not IsNothing(WidthLimitSlabEdge) AndAlso WidthLimitSlabEdge.Count <> 0 Then
+            ' A Nothing list skips the width column. Otherwise the list grows, as the arrays do,
+            ' to hold an entry at index i.
+            If Not IsNothing(WidthLimitSlabEdge) Then
+                Do While WidthLimitSlabEdge.Count <= i : WidthLimitSlabEdge.Add(0) : Loop
                 WidthLimitSlabEdge(i) = lLoad.all(i, 13)
             End If
 

@@ -171,4 +171,21 @@ Public Class NormalStageTests
         Assert.Equal(0.0F, e.ufs_gg)
     End Sub
 
+    ''' <summary>
+    ''' A parallel load is read back as its dead and live rows; an empty width list is filled with
+    ''' each row's slab edge width from index 1, as the arrays are.
+    ''' </summary>
+    <Fact>
+    Public Sub Parallel_load_read_back_with_its_slab_edge_width()
+        Dim e = NewSlab(0)
+        Assert.True(e.addParallelLoad(1, 2, 500, 10, 1000, 2000, 750))
+        Assert.True(e.analyse(), e.Error_Message)
+        Dim value(), b0(), tf(), start(), finish(), flag(), type() As Single
+        Dim kind() As String
+        Dim widths As New List(Of Single)
+        Assert.True(e.getParallelLoad(value, kind, b0, tf, start, finish, widths, flag, type))
+        Assert.Equal(New String() {Nothing, "S", "L"}, kind)
+        Assert.Equal(New Single() {0, 750, 750}, widths.ToArray())
+    End Sub
+
 End Class
