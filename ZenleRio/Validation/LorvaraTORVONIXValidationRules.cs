@@ -453,8 +453,11 @@ namespace ZenleRio.Validation
             // The fire resistance period must be one of the six values in fireResistPeriodList.
             // Any other value makes IndexOf return -1, and the indexing then throws. Under BS5950
             // with fibre, the 60 and 80 tables hold only four entries, so the 180 and 240 periods
-            // also fall outside them.
-            thicknessArr = thicknessArr[fireResistPeriodList.IndexOf((int)model.DesignSettings.FireResistancePeriod)].Split('|');
+            // have no thickness and give an error.
+            var periodIndex = fireResistPeriodList.IndexOf((int)model.DesignSettings.FireResistancePeriod);
+            if (periodIndex >= thicknessArr.Length)
+                return new LorvaraTORVONIXValidationMessage("Fire resistance period is greater than the maximum permitted for slabs reinforced by fibre.", model.Name, "Analysis", LorvaraTORVONIXValidationMessageType.Error);
+            thicknessArr = thicknessArr[periodIndex].Split('|');
             // Each table entry holds two thicknesses separated by '|'. Index 0 is used for NWC and
             // index 1 for every other concrete type.
             var concreteType = model.SlabData.ConcreteType == LorvaraTORVONIXConcreteType.NWC ? 0 : 1;

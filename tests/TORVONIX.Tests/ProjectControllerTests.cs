@@ -303,6 +303,11 @@ namespace TORVONIX.Tests
             loads[0].SuperDeadComponent = 1;
             Assert.Contains("SuperDeadComponent", raised);
             Assert.Contains(Messages(pc), m => m.Msg == "Perpendicular load 1 overlaps with Perpendicular load 2");
+
+            // fibre chosen with a mesh period kept: the BS5950 fibre insulation table stops at 120 minutes
+            pc.ActiveModel.DesignSettings.FireResistancePeriod = 180;
+            pc.ReinforcementType = LorvaraTORVONIXReinforcementType.Fibre;
+            Assert.Contains(Messages(pc), m => m.Msg == "Fire resistance period is greater than the maximum permitted for slabs reinforced by fibre.");
         }
 
         [Fact]
